@@ -210,7 +210,7 @@ Public Class CUtilities
 	End Function
 
 	Public Shared Function ArrayToCommaSeparatedString(ByVal arr As Object) As String
-		Dim sb As New Text.StringBuilder
+		Dim sb As New System.Text.StringBuilder
 		' A String argument is also IEnumerable, so its characters would be joined: "ab" gives
 		' "a,b".
 		For Each o As Object In CType(arr, IEnumerable)
@@ -238,7 +238,7 @@ Public Class CUtilities
 
 	Public Shared Function RemoveDuplicates(ByVal s As String) As String
 		Dim testString As String
-		Dim sb As New Text.StringBuilder
+		Dim sb As New System.Text.StringBuilder
 		Dim v() As String = Split(s, ",")
 		' Later copies are overwritten with " " and skipped on output, so the first occurrence
 		' keeps its place. Comparison is exact text, so "3" and "3.0" both stay.

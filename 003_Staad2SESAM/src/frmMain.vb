@@ -184,7 +184,7 @@ Public Class frmMain
                 ' rebuild and print summary for all the model elements
                 staadmodel.PrintSummary(rtModelSummary, chkIncludeSummaryDetails.Checked)
                 ' Collect 2D elements
-                m_2D_elements = staadmodel.GetElements2D
+                m_2D_elements = staadmodel.GetBeamElements
                 rtModelSummary.AppendText(vbCrLf)
                 rtModelSummary.AppendText("There are " & m_2D_elements.Count.ToString & " 2D elements in the model.")
                 ' Write Genie source file (.js)

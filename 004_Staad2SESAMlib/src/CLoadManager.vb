@@ -181,7 +181,7 @@ Public Class CLoadManager
                                     Dim valIdx As Integer = 0
                                     ' valIdx comes back as the index of the first token after the
                                     ' entity list, that is, the first load keyword.
-                                    Dim List As List(Of Integer) = m_parseUtil.ExpandInputList(inp, CGroup.EntityTypes.JOI, New List(Of String) From {"FX", "FY", "FZ", "MX", "MY", "MZ"}, valIdx, True)
+                                    Dim List As List(Of Integer) = m_parseUtil.ExpandInputList(inp, CGroup.EntityTypes.Joint, New List(Of String) From {"FX", "FY", "FZ", "MX", "MY", "MZ"}, valIdx, True)
 
                                     'process load components
                                     Dim loadValues As New Dictionary(Of CLoadManager.LoadComponents, Single)
@@ -220,7 +220,7 @@ Public Class CLoadManager
                                     inp = SplitAtoms(Line, " ")
 
                                     Dim valIdx As Integer = 0
-                                    Dim List As List(Of Integer) = m_parseUtil.ExpandInputList(inp, CGroup.EntityTypes.MEM, New List(Of String) From {"UNI", "UMO", "CON", "CMO", "LIN", "TRAP"}, valIdx, True)
+                                    Dim List As List(Of Integer) = m_parseUtil.ExpandInputList(inp, CGroup.EntityTypes.Member, New List(Of String) From {"UNI", "UMO", "CON", "CMO", "LIN", "TRAP"}, valIdx, True)
                                     Dim LoadType As CLoadItemMember.LoadCategories
                                     Dim LoadDir As CLoadItemMember.DirSpecs
                                     'Determine Load Category
@@ -365,7 +365,7 @@ Public Class CLoadManager
                                     If Not m_parseUtil.IsCommentOrBlankRecord(Line) Then
                                         inp = SplitAtoms(Line, " ")
                                         Dim valIdx As Integer = 0
-                                        Dim List As List(Of Integer) = m_parseUtil.ExpandInputList(inp, CGroup.EntityTypes.ELEMENT, New List(Of String) From {"PR", "TRA"}, valIdx, True)
+                                        Dim List As List(Of Integer) = m_parseUtil.ExpandInputList(inp, CGroup.EntityTypes.Shell, New List(Of String) From {"PR", "TRA"}, valIdx, True)
 
                                         'IF LOADING ON FULL ELEMNET COMES DEFINED AS FOLLOWS
                                         '..ELEMENT LOAD
@@ -614,7 +614,7 @@ Public Class CLoadManager
                                         listbuff(Idx) = inp(i)
                                         Idx += 1
                                     Next
-                                    List = m_parseUtil.ExpandInputList(listbuff, CGroup.EntityTypes.MEM Or CGroup.EntityTypes.ELEMENT, Nothing, -1, True)
+                                    List = m_parseUtil.ExpandInputList(listbuff, CGroup.EntityTypes.Member Or CGroup.EntityTypes.Shell, Nothing, -1, True)
                                 Else
                                     'get global direction
                                     If inp.Length = 3 Then

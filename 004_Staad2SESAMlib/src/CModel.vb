@@ -350,11 +350,11 @@ Public Class CModel
        End Property
 
        ''' <summary>
-       ''' This is the default property, so model() or model(type) returns a new list on each call.
+       ''' Returns a new list on each call.
        ''' Despite the name it returns any element whose type shares a bit with requiredType,
        ''' including shells if asked for.
        ''' </summary>
-       Default ReadOnly Property GetBeamElements(Optional ByVal requiredType As CElement.ElementTypes = CElement.ElementTypes.AnyBeams) As System.Collections.Generic.List(Of CElement)
+       ReadOnly Property GetBeamElements(Optional ByVal requiredType As CElement.ElementTypes = CElement.ElementTypes.AnyBeams) As System.Collections.Generic.List(Of CElement)
            Get
                Dim ar As New Generic.List(Of CElement)
 

@@ -166,7 +166,7 @@ Public Class CSections
             ' is then expected at words2(c1).
             c1 = 0
             '
-            buffer = m_model.Parser.ParseUtilities.ExpandInputList(words2, CGroup.EntityTypes.Line,
+            buffer = m_model.Parser.ParseUtilities.ExpandInputList(words2, CGroup.EntityTypes.Member,
                 New List(Of String)({"UPTABLE", "TAB", "TAP", "PRI"}), c1, True)
             '
             sb = New System.Text.StringBuilder

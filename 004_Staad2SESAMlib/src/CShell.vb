@@ -119,6 +119,25 @@ Public Class CShell
 		End Get
 	End Property
 
+	''' <summary>
+	''' Centroid is the average of the node coordinates. Local x runs from node 1 to node 2, local z
+	''' is the normal by the right-hand rule over the node order (x cross node 1 to node 3), and
+	''' local y = z cross x.
+	''' </summary>
+	Private Sub CalcElementAxes(ByVal incidences As List(Of Integer), ByRef xl As Vector3D, _
+	  ByRef yl As Vector3D, ByRef zl As Vector3D, ByRef centroid As Point3D)
+		centroid.Reset()
+		For Each index As Integer In incidences
+			centroid += ParentModel.Coordinates(index).Coord
+		Next
+		centroid /= incidences.Count
+
+		Dim p1 As Point3D = ParentModel.Coordinates(incidences(0)).Coord
+		xl = New Vector3D(p1, ParentModel.Coordinates(incidences(1)).Coord, True)
+		zl = Vector3D.Cross(xl, New Vector3D(p1, ParentModel.Coordinates(incidences(2)).Coord), True)
+		yl = Vector3D.Cross(zl, xl)
+	End Sub
+
 #Region "IRotateGlobal Members"
 
 	''' <summary>

@@ -1,0 +1,63 @@
+Imports System.IO
+
+''' <summary>
+''' Writes small STAAD input files into a fresh temporary folder for the tests.
+''' </summary>
+Public Module SampleModel
+    Public Const FRAME As String =
+"STAAD SPACE SAMPLE FRAME
+START JOB INFORMATION
+ENGINEER TESTS
+END JOB INFORMATION
+INPUT WIDTH 79
+UNIT METER KN
+JOINT COORDINATES
+1 0 0 0; 2 0 3 0; 3 4 3 0; 4 4 0 0
+5 0 3 4; 6 4 3 4
+MEMBER INCIDENCES
+1 1 2; 2 2 3; 3 3 4
+ELEMENT INCIDENCES SHELL
+10 2 3 6 5
+ELEMENT PROPERTY
+10 THICKNESS 0.02
+DEFINE MATERIAL START
+ISOTROPIC STEEL
+E 2.05E+008
+POISSON 0.3
+DENSITY 76.8195
+ALPHA 1.2E-005
+DAMP 0.03
+END DEFINE MATERIAL
+MEMBER PROPERTY AMERICAN
+1 3 TABLE ST W14X90
+2 PRIS YD 0.4 ZD 0.2
+CONSTANTS
+MATERIAL STEEL ALL
+SUPPORTS
+1 4 FIXED
+LOAD 1 LOADTYPE DEAD TITLE DEAD
+SELFWEIGHT Y -1
+JOINT LOAD
+2 FX 10
+MEMBER LOAD
+2 UNI GY -5
+ELEMENT LOAD
+10 PR GY -2
+LOAD 2 LOADTYPE LIVE TITLE LIVE
+JOINT LOAD
+3 FY -20
+LOAD COMBINATION 3 ULS
+1 1.2 2 1.6
+PERFORM ANALYSIS
+FINISH
+"
+
+    ''' <summary>Writes text as name in a new temporary folder and returns the file's path.</summary>
+    Public Function WriteModel(text As String, Optional name As String = "model.std") As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "s2s_" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim file As String = Path.Combine(folder, name)
+        IO.File.WriteAllText(file, text)
+        Return file
+    End Function
+End Module
