@@ -265,7 +265,7 @@ Public Class CCommandProcessor
                             Case CElement.ElementTypes.Beam2, CElement.ElementTypes.Truss
                                 Dim mbr As CMember = DirectCast(m_model.Elements(intID), CMember)
                                 ' According to STAAD doc, a cable has tensile capability and no bending stiffness
-                                mbr.ElementType = CElement.ElementTypes.TrussCompression
+                                mbr.ElementType = CElement.ElementTypes.TrussTension
                         End Select
                     Next
                 Next
@@ -682,9 +682,6 @@ Public Class CCommandProcessor
                             End Select
                         Next
                         boolReadPastEOB = False
-                        ' Returns at once, ending the CONSTANTS block after this record with
-                        ' nothing rewound.
-                        Return CParser.ParsingOutcomeTypes.ParseOK
                     Else
                         Return CParser.ParsingOutcomeTypes.ParseNotRecognized
                     End If
@@ -765,7 +762,7 @@ Public Class CCommandProcessor
     ''' </summary>
     Public Function ProcessSupports(ByVal records As CFileRecords, ByRef boolReadPastEOB As Boolean) As CParser.ParsingOutcomeTypes
         ' Process SUPPORTS command
-        Dim etTarget As CGroup.EntityTypes
+        Dim etTarget As CGroup.EntityTypes = CGroup.EntityTypes.Joint
         Dim strMaterial As String = vbNullString
 
         Try

@@ -91,7 +91,7 @@ Public Class CFileRecords
 
     Public ReadOnly Property NextRecord() As String
         Get
-            If m_curIndex < (m_records.Count - 2) Then
+            If m_curIndex < (m_records.Count - 1) Then
                 Return m_records.Item(m_curIndex + 1)
             Else
                 Return Nothing

@@ -59,7 +59,7 @@ Public Class CGroups
                 ElseIf InStr(1, records(i), NAME_PREFIX) = 1 Then
                     ' This how it occurs in the SEL file.
                     tokens = Split(records(i), " ")
-                    groupName = m_model.WashGenieName(tokens(0).ToUpper, "&-.", "_")
+                    groupName = m_model.WashGenieName(tokens(0).ToUpper, "[A-Za-z0-9_@]", "_")
                     group = Nothing
                     If m_groups.ContainsKey(groupName) Then
                         group = m_groups(groupName)

@@ -74,9 +74,9 @@ Public Class CLoadItemElementOption2
             Dim points As New List(Of TelreTia.Point3D)
             points.Add(element.Centroid.OffsetBy(element.LocalX * m_p1.X).OffsetBy(element.LocalY * m_p1.Y))
             points.Add(element.Centroid.OffsetBy(element.LocalX * m_p1.X).OffsetBy(element.LocalY * m_p2.Y))
-            points.Add(element.Centroid.OffsetBy(element.LocalX * -m_p1.X).OffsetBy(element.LocalY * m_p2.Y))
-            points.Add(element.Centroid.OffsetBy(element.LocalX * -m_p1.X).OffsetBy(element.LocalY * m_p1.Y))
-            Dim footprint As String = model.GetFootPrintPolygonGenieDefinition(element.Vertices, -1)
+            points.Add(element.Centroid.OffsetBy(element.LocalX * m_p2.X).OffsetBy(element.LocalY * m_p2.Y))
+            points.Add(element.Centroid.OffsetBy(element.LocalX * m_p2.X).OffsetBy(element.LocalY * m_p1.Y))
+            Dim footprint As String = model.GetFootPrintPolygonGenieDefinition(points, -1)
             sw.WriteLine(loadItemName & " = SurfaceLoad(" & loadCaseName & ", " & footprint & ", Component2dConstant(0, 0, " & m_value.ToString & "), " & element.LocalSystemGenieSyntax() & ");")
 
         ElseIf m_p2.IsEmpty Then

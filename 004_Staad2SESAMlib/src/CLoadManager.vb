@@ -326,16 +326,16 @@ Public Class CLoadManager
                                             End If
 
                                         Case CLoadItemMember.LoadCategories.LIN
-                                            LoadItem.F7 = m_model.UnitManager.ForceIn(inp(valIdx + 2))
-                                            LoadItem.F8 = m_model.UnitManager.ForceIn(inp(valIdx + 3))
+                                            LoadItem.F7 = CSng(inp(valIdx + 2)) * m_model.UnitManager.ForceFactorIn / m_model.UnitManager.LengthFactorIn
+                                            LoadItem.F8 = CSng(inp(valIdx + 3)) * m_model.UnitManager.ForceFactorIn / m_model.UnitManager.LengthFactorIn
                                             If valc > 2 Then
-                                                LoadItem.F9 = m_model.UnitManager.ForceIn(inp(valIdx + 4))
+                                                LoadItem.F9 = CSng(inp(valIdx + 4)) * m_model.UnitManager.ForceFactorIn / m_model.UnitManager.LengthFactorIn
                                             Else
                                                 LoadItem.F9 = -1
                                             End If
                                         Case CLoadItemMember.LoadCategories.TRAP
-                                            LoadItem.F10 = m_model.UnitManager.ForceIn(inp(valIdx + 2))
-                                            LoadItem.F11 = m_model.UnitManager.ForceIn(inp(valIdx + 3))
+                                            LoadItem.F10 = CSng(inp(valIdx + 2)) * m_model.UnitManager.ForceFactorIn / m_model.UnitManager.LengthFactorIn
+                                            LoadItem.F11 = CSng(inp(valIdx + 3)) * m_model.UnitManager.ForceFactorIn / m_model.UnitManager.LengthFactorIn
                                             If valc > 3 Then
                                                 LoadItem.F12 = m_model.UnitManager.LengthIn(inp(valIdx + 4))
                                                 LoadItem.F13 = m_model.UnitManager.LengthIn(inp(valIdx + 5))
@@ -375,7 +375,7 @@ Public Class CLoadManager
                                         If InStr(1, inp(valIdx), "PR") = 1 Then
                                             If InStr(1, inp(valIdx + 1), "Z") = 1 OrElse IsNumeric(inp(valIdx + 1)) Then 'there is no direction for full uniform pressure
                                                 'load on full element
-                                                Dim z As Integer = IIf(InStr(1, inp(valIdx + 1), "Z") = 1, 2, 1)
+                                                Dim z As Integer = valIdx + IIf(InStr(1, inp(valIdx + 1), "Z") = 1, 2, 1)
                                                 Dim loadvalue As String = CSng(inp(z))
                                                 Dim refPt1 As PointF = PointF.Empty
                                                 Dim refPt2 As PointF = PointF.Empty
@@ -864,10 +864,12 @@ Public Class CLoadManager
                                 '= > Y - > -Z
                                 'Therefore
                                 lmem.DirSpec = CLoadItemMember.DirSpecs.YGlobal
-                                ' Only the intensities F1, F5, F10 and F11 change sign. Positions
-                                ' along the member keep their values.
+                                ' Only the intensities F1, F5, F7, F8, F10 and F11 change sign.
+                                ' Positions along the member keep their values.
                                 lmem.F1 = -lmem.F1
                                 lmem.F5 = -lmem.F5
+                                lmem.F7 = -lmem.F7
+                                lmem.F8 = -lmem.F8
                                 lmem.F10 = -lmem.F10
                                 lmem.F11 = -lmem.F11
                         End Select

@@ -208,7 +208,7 @@ Public Class CMaterials
                     End If
 
                     With genieMaterial
-                        .Name = materialName
+                        .Name = materialName.ToUpper
                         ' G = -1 marks "not given" so it can be derived after the block. E,
                         ' Poisson and Yield are not reset: a redefined standard material keeps its
                         ' built-in values unless the block overrides them.
@@ -297,7 +297,7 @@ Public Class CMaterials
                         Dim genieMaterial As New CMaterialOrthotropic
 
                         With genieMaterial
-                            .Name = materialName
+                            .Name = materialName.ToUpper
                             .G_XY_SHEAR = -1
                             .Density = 0
                             .Alpha_X = 0

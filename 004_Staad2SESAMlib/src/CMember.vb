@@ -417,14 +417,12 @@ Public Class CMember
                 xl.x = ex / leng
                 xl.y = ey / leng
                 xl.z = ez / leng
-                'Vector Yl = is found in the X-Y plane by rotating Xl clockwise 90 deg.
-                yl.x = -ey / leng_xy
-                yl.y = ex / leng_xy
-                yl.z = 0
-                'Vector Zl is the cross product of Xl and Yl
-                zl.x = -(ez / leng) * (ex / leng_xy)
-                zl.y = -(ez / leng) * (ey / leng_xy)
-                zl.z = leng_xy / leng
+                'Vector Zl is horizontal: the unit vector of Xl cross global Y
+                zl.x = -ez / leng_xz
+                zl.y = 0
+                zl.z = ex / leng_xz
+                'Vector Yl is the cross product of Zl and Xl
+                yl = Vector3D.Cross(zl, xl)
             End If
         End If
 

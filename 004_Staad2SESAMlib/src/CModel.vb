@@ -1156,7 +1156,6 @@ Public Class CModel
                        ' The load counters run across all load cases, so PLoad and LLoad names
                        ' stay unique in the whole file.
                        Dim kk_pLoad As Integer = 0, kk_LLoad As Integer = 0
-                       Dim kk_puDL As Integer = 0
 
                        For Each lc As CLoadCase In m_loadManager.LoadCases.Values
                            If lc.LoadType <> CLoadManager.LoadTypes.Combination Then
@@ -1238,15 +1237,25 @@ Public Class CModel
                                                Dim mshell As CShell = CType(m_elements(mbrIndex), CShell)
                                                Dim msc As CShell = mshell
 
-                                               kk_puDL += 1
+                                               kk_LLoad += 1
 
                                                mloadm.WriteGenieLoadSyntax(sw, m_GENIE_PREFIX_LOAD_MEMBER & kk_LLoad.ToString, sLCase, Me, mshell)
                                                msc = Nothing
                                            Next
 
                                        Case CLoadItemBase.LoadItemTypes.ElementLoad_Opt2
+                                           Dim mloadLocal As CLoadItemElementOption2 = CType(li, CLoadItemElementOption2)
+                                           For Each mbrIndex As Integer In mloadLocal.TargetItems
+                                               kk_LLoad += 1
+                                               mloadLocal.WriteGenieLoadSyntax(sw, m_GENIE_PREFIX_LOAD_MEMBER & kk_LLoad.ToString, sLCase, Me, CType(m_elements(mbrIndex), CShell))
+                                           Next
 
                                        Case CLoadItemBase.LoadItemTypes.ElementLoad_Opt3
+                                           Dim mloadInPlane As CLoadItemElementOption3 = CType(li, CLoadItemElementOption3)
+                                           For Each mbrIndex As Integer In mloadInPlane.TargetItems
+                                               kk_LLoad += 1
+                                               mloadInPlane.WriteGenieLoadSyntax(sw, m_GENIE_PREFIX_LOAD_MEMBER & kk_LLoad.ToString, sLCase, Me, CType(m_elements(mbrIndex), CShell))
+                                           Next
 
                                        Case CLoadItemBase.LoadItemTypes.ElementLoad_Opt4
                                            'Staad syntax: ELEMENT LOAD ... [AREA <Area>] PRESSURE <Pressure_Value> ... [<Load_Type>]
@@ -1260,7 +1269,7 @@ Public Class CModel
                                                Dim mshell As CShell = CType(m_elements(mbrIndex), CShell)
                                                Dim msc As CShell = mshell
 
-                                               kk_puDL += 1
+                                               kk_LLoad += 1
 
                                                'Distributed shell load defines load value per area:
                                                mloadDistributed.WriteGenieLoadSyntax(sw, m_GENIE_PREFIX_LOAD_MEMBER & kk_LLoad.ToString, sLCase, Me, mshell)

@@ -229,11 +229,11 @@ Public Class CUnits
 
 
     Public Function MomentIn(ByVal value As Single) As Single
-        Return value * (m_forceFactorIn / m_lengthFactorIn)
+        Return value * (m_forceFactorIn * m_lengthFactorIn)
     End Function
 
     Public Function MomentOut(ByVal value As Single) As Single
-        Return value / (m_forceFactorIn / m_lengthFactorIn)
+        Return value / (m_forceFactorIn * m_lengthFactorIn)
     End Function
 
 

@@ -1,0 +1,167 @@
+Imports System.IO
+Imports Staad2SESAMlib
+Imports TelreTia
+Imports Xunit
+
+''' <summary>
+''' One test for each converter slip that was seen on valid STAAD input, grouped by the part it
+''' rests on: parse, units, loads and the GeniE script.
+''' </summary>
+Public Class ConverterSlipTests
+    Private Const BASE As String =
+"STAAD SPACE
+UNIT METER KN
+JOINT COORDINATES
+1 0 0 0; 2 4 0 0; 3 4 0 4; 4 0 0 4; 5 0 3 0
+MEMBER INCIDENCES
+1 1 2; 2 1 5; 3 5 2; 4 2 3
+ELEMENT INCIDENCES SHELL
+20 1 2 3 4
+ELEMENT PROPERTY
+20 THICKNESS 0.1
+"
+
+    ''' <summary>Parses BASE and more, writes the script; returns the model, the script and the log.</summary>
+    Private Shared Function Convert(more As String, ByRef js As String, ByRef log As String, Optional rotateZUp As Boolean = False) As CModel
+        Dim file As String = WriteModel(BASE & more & "FINISH" & vbLf)
+        Dim model As New CModel
+        Assert.True(model.Parse(file, file & ".lis", New CParser.ParseOptions))
+        model.WriteGenieFile(file & ".js", New CParser.ParseOptions, New CModel.GenieOptions With {.PointTolerance = 0.001F, .RotateZUp = rotateZUp})
+        js = IO.File.ReadAllText(file & ".js")
+        log = IO.File.ReadAllText(file & ".lis")
+        Return model
+    End Function
+
+    ' ---- parse ----
+
+    <Fact>
+    Public Sub GroupNamesAreStoredAsTheyAreLookedUp()
+        Dim js As String = Nothing, log As String = Nothing
+        Dim model As CModel = Convert("START GROUP DEFINITION" & vbLf & "MEMBER" & vbLf & "_COLS 2 3" & vbLf & "_SLAB 1" & vbLf & "END GROUP DEFINITION" & vbLf &
+                                      "MEMBER PROPERTY AMERICAN" & vbLf & "_COLS TABLE ST W14X90" & vbLf, js, log)
+        Assert.True(model.Groups.HasGroup("_COLS"))
+        Assert.True(model.Groups.HasGroup("_SLAB"))
+        Assert.Equal("AMERICAN@TABLE@ST@W14X90", CType(model.Elements(3), CMember).Section.Name)
+        Assert.Contains("Bm2.section = AME_W14X90;", js)
+    End Sub
+
+    <Fact>
+    Public Sub SupportsTakeJointGroups()
+        Dim js As String = Nothing, log As String = Nothing
+        Convert("START GROUP DEFINITION" & vbLf & "JOINT" & vbLf & "_BASE 1 2" & vbLf & "END GROUP DEFINITION" & vbLf &
+                "SUPPORTS" & vbLf & "_BASE FIXED" & vbLf, js, log)
+        Assert.Contains("Bnd1 = SupportPoint(Point(0.00,0.00,0.00));", js)
+        Assert.Contains("Bnd2 = SupportPoint(Point(4.00,0.00,0.00));", js)
+    End Sub
+
+    <Fact>
+    Public Sub CableIsTensionOnly()
+        Dim js As String = Nothing, log As String = Nothing
+        Convert("MEMBER CABLE" & vbLf & "2" & vbLf, js, log)
+        Assert.Contains("Bm2.beamType = TrussDefaultTension;", js)
+    End Sub
+
+    <Fact>
+    Public Sub BetaForAllLeavesTheConstantsBlockOpen()
+        Dim js As String = Nothing, log As String = Nothing
+        Dim model As CModel = Convert("CONSTANTS" & vbLf & "BETA 90 ALL" & vbLf & "MATERIAL STEEL ALL" & vbLf, js, log)
+        Assert.DoesNotContain("Not recognized", log)
+        Assert.Equal(90.0F, CType(model.Elements(1), CMember).BetaAngle)
+        Assert.Equal("STEEL", model.Elements(20).MaterialName)
+    End Sub
+
+    <Fact>
+    Public Sub LastLoadCaseBeforeFinishIsRead()
+        Dim js As String = Nothing, log As String = Nothing
+        Dim model As CModel = Convert("LOAD 1" & vbLf & "JOINT LOAD" & vbLf & "2 FX 10" & vbLf, js, log)
+        Assert.DoesNotContain("ERR", log)
+        Assert.Contains("OK: LOAD 1", log)
+    End Sub
+
+    <Fact>
+    Public Sub MemberAxesInYUpModelKeepLocalZHorizontal()
+        Dim js As String = Nothing, log As String = Nothing
+        Dim file As String = WriteModel("STAAD SPACE" & vbLf & "JOINT COORDINATES" & vbLf & "1 4 0 0; 2 0 0 0; 3 0 0.001 0" & vbLf &
+                                        "MEMBER INCIDENCES" & vbLf & "1 1 2; 2 1 3" & vbLf & "FINISH" & vbLf)
+        Dim model As New CModel
+        Assert.True(model.Parse(file, file & ".lis", New CParser.ParseOptions))
+        Dim flat As CMember = CType(model.Elements(1), CMember), rising As CMember = CType(model.Elements(2), CMember)
+        Assert.True(flat.LocalZ.Equals(New Vector3D(0, 0, -1)))
+        Assert.True(rising.LocalZ.Equals(New Vector3D(0, 0, -1)))
+        Assert.True(rising.LocalY.Equals(New Vector3D(0, 1, 0), 0.001F))
+    End Sub
+
+    ' ---- units ----
+
+    <Fact>
+    Public Sub MomentIsForceTimesLength()
+        Dim js As String = Nothing, log As String = Nothing
+        Dim model As CModel = Convert("UNIT FEET KIP" & vbLf & "LOAD 1" & vbLf & "JOINT LOAD" & vbLf & "4 MZ 10" & vbLf & "LOAD 2" & vbLf, js, log)
+        Dim item As CLoadItemJoint = CType(model.LoadManager.LoadCases(1).LoadItems(0), CLoadItemJoint)
+        Assert.Equal(13558.18F, item.LoadValues(CLoadManager.LoadComponents.MomentZ), 0)
+        Assert.Equal(10.0F, model.UnitManager.MomentOut(13558.18F), 3)
+    End Sub
+
+    <Fact>
+    Public Sub LinearAndTrapezoidalIntensitiesAreForcePerLength()
+        Dim js As String = Nothing, log As String = Nothing
+        Dim model As CModel = Convert("UNIT FEET KIP" & vbLf & "LOAD 1" & vbLf & "MEMBER LOAD" & vbLf & "1 LIN GY -1 -1" & vbLf & "1 TRAP GY -1 -1" & vbLf & "LOAD 2" & vbLf, js, log)
+        Dim lin As CLoadItemMember = CType(model.LoadManager.LoadCases(1).LoadItems(0), CLoadItemMember)
+        Dim trap As CLoadItemMember = CType(model.LoadManager.LoadCases(1).LoadItems(1), CLoadItemMember)
+        For Each value As Single In {lin.F7, lin.F8, trap.F10, trap.F11}
+            Assert.Equal(-14593.9F, value, 0)
+        Next
+    End Sub
+
+    ' ---- loads ----
+
+    <Fact>
+    Public Sub PressureWithoutDirectionReadsItsValue()
+        Dim js As String = Nothing, log As String = Nothing
+        Dim model As CModel = Convert("LOAD 1" & vbLf & "ELEMENT LOAD" & vbLf & "20 PR -0.1" & vbLf & "20 PR Z -0.2 1 1" & vbLf & "JOINT LOAD" & vbLf & "2 FX 10" & vbLf & "LOAD 2" & vbLf, js, log)
+        Dim items As List(Of CLoadItemBase) = model.LoadManager.LoadCases(1).LoadItems
+        Assert.Equal(3, items.Count)
+        Assert.Equal(-100.0F, CType(items(0), CLoadItemElementOption2).Value, 2)
+        Assert.Equal(-200.0F, CType(items(1), CLoadItemElementOption2).Value, 2)
+        Assert.Equal(CLoadManager.ElementLoadTypes.Concentrated, CType(items(1), CLoadItemElementOption2).LoadType)
+    End Sub
+
+    <Fact>
+    Public Sub GlobalZMemberLoadsTurnWithTheModel()
+        Dim js As String = Nothing, log As String = Nothing
+        Convert("LOAD 1" & vbLf & "MEMBER LOAD" & vbLf & "3 UNI GZ 1" & vbLf & "3 LIN GZ 1 2" & vbLf & "LOAD 2" & vbLf, js, log, True)
+        Assert.Contains("Component1dLinear(Vector3d(0, -1000, 0), Vector3d(0, -1000, 0))", js)
+        Assert.Contains("Component1dLinear(Vector3d(0, -1000, 0), Vector3d(0, -2000, 0))", js)
+    End Sub
+
+    <Fact>
+    Public Sub PartialAreaPressureCoversItsRectangle()
+        Dim js As String = Nothing, log As String = Nothing
+        ' Plate 20: centroid (2,0,2), local x = global X, local y = global Z
+        Convert("LOAD 1" & vbLf & "ELEMENT LOAD" & vbLf & "20 PR GY -0.1 1 1 -0.5 -1" & vbLf & "20 PR Z -0.1 1 1 -0.5 -1" & vbLf & "LOAD 2" & vbLf, js, log)
+        Dim rectangle As String = "FootprintPolygon(Point(3.00,0.00,3.00),Point(3.00,0.00,1.00),Point(1.50,0.00,1.00),Point(1.50,0.00,3.00))"
+        Assert.Contains("LLoad1 = SurfaceLoad(LCase1, " & rectangle & ", Component2dConstant(0, -100, 0));", js)
+        Assert.Contains("LLoad2 = SurfaceLoad(LCase1, " & rectangle & ", Component2dConstant(0, 0, -100), Pl20.localSystem());", js)
+    End Sub
+
+    ' ---- GeniE script ----
+
+    <Fact>
+    Public Sub EveryLineAndElementLoadHasItsOwnName()
+        Dim js As String = Nothing, log As String = Nothing
+        Convert("LOAD 1" & vbLf & "MEMBER LOAD" & vbLf & "1 UNI GY -1" & vbLf & "ELEMENT LOAD" & vbLf & "20 PR GY -1" & vbLf & "20 PR -2" & vbLf & "20 PR LX 3" & vbLf & "LOAD 2" & vbLf, js, log)
+        Assert.Contains("LLoad1 = LineLoad(LCase1, FootprintBeam(Bm1", js)
+        Assert.Contains("LLoad2 = SurfaceLoad(LCase1, FootprintPolygon(", js)
+        Assert.Contains("LLoad3 = SurfaceLoad(LCase1, FootprintPolygon(Point(0.00,0.00,0.00),Point(4.00,0.00,0.00),Point(4.00,0.00,4.00),Point(0.00,0.00,4.00)), Component2dConstant(0, 0, -2000), Pl20.localSystem());", js)
+        Assert.Contains("LLoad4 = SurfaceLoad(LCase1, FootprintPlate(Pl20, psFront), Component2dConstant(3000, 0, 0), Pl20.localSystem());", js)
+    End Sub
+
+    <Fact>
+    Public Sub MaterialIsDefinedUnderTheNameElementsUse()
+        Dim js As String = Nothing, log As String = Nothing
+        Convert("DEFINE MATERIAL START" & vbLf & "ISOTROPIC MySteel" & vbLf & "E 2.05E+008" & vbLf & "POISSON 0.3" & vbLf & "END DEFINE MATERIAL" & vbLf &
+                "CONSTANTS" & vbLf & "MATERIAL MySteel ALL" & vbLf, js, log)
+        Assert.Contains("MYSTEEL = Material(", js)
+        Assert.Contains("Bm1.material = MYSTEEL;", js)
+    End Sub
+End Class
