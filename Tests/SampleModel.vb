@@ -1,7 +1,9 @@
 Imports System.IO
+Imports System.Reflection
 
 ''' <summary>
-''' Writes small STAAD input files into a fresh temporary folder for the tests.
+''' Writes small STAAD input files into a fresh temporary folder for the tests, and reaches a
+''' form's private members the way its own event handlers do.
 ''' </summary>
 Public Module SampleModel
     Public Const FRAME As String =
@@ -63,4 +65,22 @@ FINISH
         IO.File.WriteAllText(file, text)
         Return file
     End Function
+
+    Private Const FLAGS As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+
+    ''' <summary>Calls the private method name of target.</summary>
+    Public Function CallPrivate(target As Object, name As String, ParamArray args() As Object) As Object
+        Return target.GetType.GetMethod(name, FLAGS).Invoke(target, args)
+    End Function
+
+    ''' <summary>Reads the private property or field name of target (a form's controls are properties).</summary>
+    Public Function Member(Of T)(target As Object, name As String) As T
+        Dim prop As PropertyInfo = target.GetType.GetProperty(name, FLAGS)
+        Return CType(If(prop IsNot Nothing, prop.GetValue(target), target.GetType.GetField(name, FLAGS).GetValue(target)), T)
+    End Function
+
+    ''' <summary>Sets the private field name of target.</summary>
+    Public Sub SetField(target As Object, name As String, value As Object)
+        target.GetType.GetField(name, FLAGS).SetValue(target, value)
+    End Sub
 End Module

@@ -304,14 +304,15 @@ Public Class CDBUtilities
                 Return (CType(item, Single) * 0.0254F).ToString
             Case "IN^2", "IN^3", "IN^4", "IN^5", "IN^6"
                 Dim parts() As String = unit.Split("^")
-                ' The exponent is the text after "^", so "IN^4" raises the scaled value to 4.
-                Return ((CType(item, Single) * 0.0254F) ^ CType(parts(1), Single)).ToString
+                ' The exponent is the text after "^", so "IN^4" scales the value by the unit
+                ' factor to the power 4.
+                Return (CType(item, Single) * 0.0254F ^ CType(parts(1), Single)).ToString
             Case "MM^2", "MM^3", "MM^4", "MM^5", "MM^6"
                 Dim parts() As String = unit.Split("^")
-                Return ((CType(item, Single) / 1000) ^ CType(parts(1), Single)).ToString
+                Return (CType(item, Single) / 1000 ^ CType(parts(1), Single)).ToString
             Case "CM^2", "CM^3", "CM^4", "CM^5", "CM^6"
                 Dim parts() As String = unit.Split("^")
-                Return ((CType(item, Single) / 100) ^ CType(parts(1), Single)).ToString
+                Return (CType(item, Single) / 100 ^ CType(parts(1), Single)).ToString
             Case "KSI"
                 ' Kips per square inch to meganewtons per square metre: 1 ksi is about 6.895, so
                 ' 50 becomes about 344.7.

@@ -12,15 +12,22 @@ Public Class frmSectionManager
     Private m_boolInitialized As Boolean = False
 
     Public Sub LoadAndShow(ByVal owner As Form, ByVal beamElements As List(Of CElement))
-        Me.Text = My.Application.Info.Title
         m_2D_elements = beamElements
+        Me.ShowDialog(owner)
+    End Sub
+
+    ''' <summary>
+    ''' Sets the form up both when LoadAndShow opens it and when My.Application shows it as the
+    ''' main form, with no model.
+    ''' </summary>
+    Private Sub frmSectionManager_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Me.Text = My.Application.Info.Title
         SetupGUI()
         ' Set only after SetupGUI has added the columns, because Form_Resize indexes Columns(0) to
         ' (2) and would fail on a resize that comes earlier.
         m_boolInitialized = True
         ' Stays disabled until a folder with at least one .mdb file has been read.
         btnProcessSections.Enabled = False
-        Me.ShowDialog(owner)
     End Sub
    
     Private Sub SetupGUI()
