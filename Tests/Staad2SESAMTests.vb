@@ -31,15 +31,22 @@ Public Class Staad2SESAMTests
     End Sub
 
     <Fact>
-    Public Sub ConvertIsEnabledOnlyForAnExistingFile()
+    Public Sub ConvertIsEnabledOnlyForAnExistingFileTypedOrDropped()
         Dim file As String = WriteModel(FRAME)
         Using form As New frmMain
             Dim box As TextBox = Member(Of TextBox)(form, "txtStaadModelFile")
             box.Text = file & ".missing"
             Assert.False(Member(Of Button)(form, "btnParse").Enabled)
-            box.Text = file
+            Dim drop As New DragEventArgs(New DataObject(DataFormats.FileDrop, {file}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.None)
+            CallPrivate(form, "txtStaadModelFile_DragEnter", box, drop)
+            Assert.Equal(DragDropEffects.Copy, drop.Effect)
+            CallPrivate(form, "txtStaadModelFile_DragDrop", box, drop)
+            Assert.Equal(file, box.Text)
             Assert.True(Member(Of Button)(form, "btnParse").Enabled)
             Assert.False(Member(Of Button)(form, "btnSections").Enabled)
+            Dim other As New DragEventArgs(New DataObject(DataFormats.FileDrop, {file & ".txt"}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
+            CallPrivate(form, "txtStaadModelFile_DragEnter", box, other)
+            Assert.Equal(DragDropEffects.None, other.Effect)
         End Using
     End Sub
 End Class
