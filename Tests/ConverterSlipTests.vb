@@ -23,12 +23,11 @@ ELEMENT PROPERTY
 
     ''' <summary>Parses BASE and more, writes the script; returns the model, the script and the log.</summary>
     Private Shared Function Convert(more As String, ByRef js As String, ByRef log As String, Optional rotateZUp As Boolean = False) As CModel
-        Dim file As String = WriteModel(BASE & more & "FINISH" & vbLf)
-        Dim model As New CModel
-        Assert.True(model.Parse(file, file & ".lis", New CParser.ParseOptions))
+        Dim file As String = Nothing
+        Dim model As CModel = ParseModel(BASE & more & "FINISH" & vbLf, file)
         model.WriteGenieFile(file & ".js", New CParser.ParseOptions, New CModel.GenieOptions With {.PointTolerance = 0.001F, .RotateZUp = rotateZUp})
         js = IO.File.ReadAllText(file & ".js")
-        log = IO.File.ReadAllText(file & ".lis")
+        log = IO.File.ReadAllText(Path.ChangeExtension(file, ".lis"))
         Return model
     End Function
 
@@ -80,11 +79,9 @@ ELEMENT PROPERTY
 
     <Fact>
     Public Sub MemberAxesInYUpModelKeepLocalZHorizontal()
-        Dim js As String = Nothing, log As String = Nothing
-        Dim file As String = WriteModel("STAAD SPACE" & vbLf & "JOINT COORDINATES" & vbLf & "1 4 0 0; 2 0 0 0; 3 0 0.001 0" & vbLf &
-                                        "MEMBER INCIDENCES" & vbLf & "1 1 2; 2 1 3" & vbLf & "FINISH" & vbLf)
-        Dim model As New CModel
-        Assert.True(model.Parse(file, file & ".lis", New CParser.ParseOptions))
+        Dim file As String = Nothing
+        Dim model As CModel = ParseModel("STAAD SPACE" & vbLf & "JOINT COORDINATES" & vbLf & "1 4 0 0; 2 0 0 0; 3 0 0.001 0" & vbLf &
+                                         "MEMBER INCIDENCES" & vbLf & "1 1 2; 2 1 3" & vbLf & "FINISH" & vbLf, file)
         Dim flat As CMember = CType(model.Elements(1), CMember), rising As CMember = CType(model.Elements(2), CMember)
         Assert.True(flat.LocalZ.Equals(New Vector3D(0, 0, -1)))
         Assert.True(rising.LocalZ.Equals(New Vector3D(0, 0, -1)))

@@ -1,5 +1,7 @@
 Imports System.IO
 Imports System.Reflection
+Imports Staad2SESAMlib
+Imports Xunit
 
 ''' <summary>
 ''' Writes small STAAD input files into a fresh temporary folder for the tests, and reaches a
@@ -64,6 +66,14 @@ FINISH
         Dim file As String = Path.Combine(folder, name)
         IO.File.WriteAllText(file, text)
         Return file
+    End Function
+
+    ''' <summary>Writes text as a model file, parses it (the log goes beside it as .lis) and returns the model.</summary>
+    Public Function ParseModel(text As String, ByRef file As String, Optional withPMember As Boolean = False) As CModel
+        file = WriteModel(text)
+        Dim model As New CModel
+        Assert.True(model.Parse(file, Path.ChangeExtension(file, ".lis"), New CParser.ParseOptions With {.ParsePMember = withPMember}))
+        Return model
     End Function
 
     Private Const FLAGS As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance

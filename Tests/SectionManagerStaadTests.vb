@@ -107,9 +107,8 @@ INSERT INTO [C Shapes] VALUES ('C10X20', 10.0);"
 
     <Fact>
     Public Sub MapsModelSectionsOntoTheDatabase()
-        Dim file As String = WriteModel(FRAME.Replace("2 PRIS YD 0.4 ZD 0.2", "2 TABLE ST W99X999"))
-        Dim model As New CModel
-        Assert.True(model.Parse(file, file & ".lis", New CParser.ParseOptions))
+        Dim file As String = Nothing
+        Dim model As CModel = ParseModel(FRAME.Replace("2 PRIS YD 0.4 ZD 0.2", "2 TABLE ST W99X999"), file)
         Using form As New frmMapSections
             SetField(form, "m_2D_elements", model.GetBeamElements)
             SetField(form, "m_DBInfo", Collect(MakeDatabase()))

@@ -4,17 +4,10 @@ Imports TelreTia
 Imports Xunit
 
 Public Class Staad2SESAMlibTests
-    Private Shared Function Parsed(text As String, ByRef file As String, Optional withPMember As Boolean = False) As CModel
-        file = WriteModel(text)
-        Dim model As New CModel
-        Assert.True(model.Parse(file, Path.ChangeExtension(file, ".lis"), New CParser.ParseOptions With {.ParsePMember = withPMember}))
-        Return model
-    End Function
-
     <Fact>
     Public Sub ParseBuildsTheModelAndLogsEveryLine()
         Dim file As String = Nothing
-        Dim model As CModel = Parsed(FRAME, file)
+        Dim model As CModel = ParseModel(FRAME, file)
         Assert.Equal(6, model.Coordinates.Count)
         Assert.Equal(CModel.DOFCodes.All, model.Coordinates(1).Boundary)
         Assert.Equal(3, model.GetBeamElements.Count)
@@ -41,7 +34,7 @@ Public Class Staad2SESAMlibTests
     <Fact>
     Public Sub SummaryListsDetailsOnlyWhenAsked()
         Dim file As String = Nothing
-        Dim model As CModel = Parsed(FRAME, file)
+        Dim model As CModel = ParseModel(FRAME, file)
         Dim rt As New RichTextBox
         model.PrintSummary(rt)
         Assert.Contains("Coordinates: 6", rt.Text)
@@ -56,7 +49,7 @@ Public Class Staad2SESAMlibTests
     <Fact>
     Public Sub GenieScriptHoldsGeometryPropertiesAndLoads()
         Dim file As String = Nothing
-        Dim model As CModel = Parsed(FRAME, file, True)
+        Dim model As CModel = ParseModel(FRAME, file, True)
         Dim js As String = Path.ChangeExtension(file, ".js")
         model.WriteGenieFile(js, New CParser.ParseOptions With {.ParsePMember = True}, New CModel.GenieOptions With {.PointTolerance = 0.01F, .UseTolerantModeling = True})
         Dim text As String = IO.File.ReadAllText(js)
@@ -76,7 +69,7 @@ Public Class Staad2SESAMlibTests
     <Fact>
     Public Sub RotationToZUpMovesGeometrySupportsAndLoads()
         Dim file As String = Nothing
-        Dim model As CModel = Parsed(FRAME, file)
+        Dim model As CModel = ParseModel(FRAME, file)
         Dim js As String = Path.ChangeExtension(file, ".js")
         model.WriteGenieFile(js, New CParser.ParseOptions, New CModel.GenieOptions With {.PointTolerance = 0.001F, .RotateZUp = True})
         Dim text As String = IO.File.ReadAllText(js)
@@ -90,7 +83,7 @@ Public Class Staad2SESAMlibTests
     <Fact>
     Public Sub PreFIXFileListsPointsLinesSurfacesAndSets()
         Dim file As String = Nothing
-        Dim model As CModel = Parsed(FRAME.Replace("CONSTANTS", "START GROUP DEFINITION" & vbLf & "MEMBER" & vbLf & "_COLS 1 3" & vbLf & "END GROUP DEFINITION" & vbLf & "CONSTANTS"), file)
+        Dim model As CModel = ParseModel(FRAME.Replace("CONSTANTS", "START GROUP DEFINITION" & vbLf & "MEMBER" & vbLf & "_COLS 1 3" & vbLf & "END GROUP DEFINITION" & vbLf & "CONSTANTS"), file)
         Dim fix As String = Path.ChangeExtension(file, ".txt")
         model.WritePreFIXFile(fix)
         Dim lines As String() = IO.File.ReadAllLines(fix)
@@ -106,7 +99,7 @@ Public Class Staad2SESAMlibTests
     <Fact>
     Public Sub ShellAxesFollowTheNodeOrder()
         Dim file As String = Nothing
-        Dim shell As CShell = CType(Parsed(FRAME, file).Elements(10), CShell)
+        Dim shell As CShell = CType(ParseModel(FRAME, file).Elements(10), CShell)
         ' Nodes 2 (0,3,0), 3 (4,3,0), 6 (4,3,4), 5 (0,3,4)
         Assert.True(shell.LocalX.Equals(New Vector3D(1, 0, 0)))
         Assert.True(shell.LocalZ.Equals(New Vector3D(0, -1, 0)))
