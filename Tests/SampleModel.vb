@@ -3,6 +3,9 @@ Imports System.Reflection
 Imports Staad2SESAMlib
 Imports Xunit
 
+' The forms of Mono's Windows Forms share one X display: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Writes small STAAD input files into a fresh temporary folder for the tests, and reaches a
 ''' form's private members the way its own event handlers do.

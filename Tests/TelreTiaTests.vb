@@ -85,11 +85,13 @@ Public Class TelreTiaTests
                                        f.DialogResult = DialogResult.Cancel
                                    Next
                                End Sub
+        ' A folder of its own: Mono's file dialog can hang when it is cancelled while it still lists a big folder.
+        Dim folder As String = Path.GetDirectoryName(WriteModel(""))
         timer.Start()
-        Assert.Equal("", CUtilities.GetInputFile(Path.GetTempPath, "Pick"))
-        Assert.Null(CUtilities.GetInputFiles(Path.GetTempPath, "Pick"))
-        Assert.Equal("", CUtilities.GetOutputFile(Path.GetTempPath, "Save"))
-        Assert.Equal("", CUtilities.GetFolder(Path.GetTempPath))
+        Assert.Equal("", CUtilities.GetInputFile(folder, "Pick"))
+        Assert.Null(CUtilities.GetInputFiles(folder, "Pick"))
+        Assert.Equal("", CUtilities.GetOutputFile(folder, "Save"))
+        Assert.Equal("", CUtilities.GetFolder(folder))
         timer.Stop()
     End Sub
 End Class
