@@ -132,6 +132,24 @@ ELEMENT PROPERTY
     End Sub
 
     <Fact>
+    Public Sub TriangularPeakIsToldApartFromNoPeakAndTurnsWithTheModel()
+        Dim js As String = Nothing, log As String = Nothing
+        Convert("LOAD 1" & vbLf & "MEMBER LOAD" & vbLf & "3 LIN GY 0 0 -3" & vbLf & "3 LIN GZ 0 0 -3" & vbLf & "LOAD 2" & vbLf, js, log, True)
+        Assert.Contains("LLoad1_tri1 = LineLoad(LCase1, FootprintBeam(Bm3, 0.0, 0.5), Component1dLinear(Vector3d(0, 0, 0), Vector3d(0, 0, -3000)));", js)
+        Assert.Contains("LLoad1_tri2 = LineLoad(LCase1, FootprintBeam(Bm3, 0.5, 1.0), Component1dLinear(Vector3d(0, 0, -3000), Vector3d(0, 0, 0)));", js)
+        Assert.Contains("LLoad2_tri1 = LineLoad(LCase1, FootprintBeam(Bm3, 0.0, 0.5), Component1dLinear(Vector3d(0, 0, 0), Vector3d(0, 3000, 0)));", js)
+    End Sub
+
+    <Fact>
+    Public Sub ElementLoadPointsAreInTheInputLengthUnit()
+        Dim js As String = Nothing, log As String = Nothing
+        ' Plate 20: centroid (2,0,2), local x = global X, local y = global Z; 1 ft = 0.3048 m
+        Convert("UNIT FEET KIP" & vbLf & "LOAD 1" & vbLf & "ELEMENT LOAD" & vbLf & "20 PR GY -0.1 1 1 -1 -1" & vbLf & "20 PR -1 1 -1" & vbLf & "LOAD 2" & vbLf, js, log)
+        Assert.Contains("FootprintPolygon(Point(2.30,0.00,2.30),Point(2.30,0.00,1.70),Point(1.70,0.00,1.70),Point(1.70,0.00,2.30))", js)
+        Assert.Contains("LLoad2 = PointLoad(LCase1, Point(2.30,0.00,1.70),", js)
+    End Sub
+
+    <Fact>
     Public Sub PartialAreaPressureCoversItsRectangle()
         Dim js As String = Nothing, log As String = Nothing
         ' Plate 20: centroid (2,0,2), local x = global X, local y = global Z

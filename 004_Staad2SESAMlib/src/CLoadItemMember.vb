@@ -71,8 +71,8 @@ Public Class CLoadItemMember
     Private m_f7_linValueAtStart As Single
     Private m_f8_linValueAtEnd As Single
     ''' <summary>
-    ''' A value of zero or more makes the writer emit a symmetric triangle and ignore F7 and F8. A
-    ''' negative value selects the plain linear load from F7 to F8.
+    ''' A given value, of any sign, makes the writer emit a symmetric triangle and ignore F7 and F8.
+    ''' NaN, the marker for no given peak, selects the plain linear load from F7 to F8.
     ''' </summary>
     Private m_f9_triangValue As Single
     '------------------------------------------------------
@@ -197,7 +197,7 @@ Public Class CLoadItemMember
     End Property
 
     ''' <summary>
-    ''' This value is compared with zero to choose between the triangular and linear forms. Zero
+    ''' NaN (no peak given) chooses the linear form, any other value the triangular one. Zero
     ''' itself counts as triangular and gives two segments with zero peak.
     ''' </summary>
     Public Property F9 As Single
@@ -400,7 +400,7 @@ Public Class CLoadItemMember
                 ' A triangle with its peak at mid-span is written as two linear segments: 0 to
                 ' peak over 0.0 to 0.5, then peak to 0 over 0.5 to 1.0. For example, F9 = 10 gives
                 ' 0 to 10 on the first half and 10 to 0 on the second.
-                If m_f9_triangValue >= 0 Then
+                If Not Single.IsNaN(m_f9_triangValue) Then
                     ' The end values are forced to zero so that F7 and F8 cannot leak into the
                     ' triangle.
                     fx_start = 0

@@ -288,10 +288,10 @@ Public Class CLoadManager
                                             If valc > 1 Then
                                                 LoadItem.F2 = m_model.UnitManager.LengthIn(inp(valIdx + 3))
                                             Else
-                                                ' Absent values are stored as -1 for F2, F3, F6, F9,
-                                                ' F12 and F13, and as 0 for F4. Code reading these
-                                                ' fields has to tell the -1 marker apart from a real
-                                                ' value.
+                                                ' Absent values are stored as -1 for F2, F3, F6, F12
+                                                ' and F13, as NaN for F9 (a peak may be negative), and
+                                                ' as 0 for F4. Code reading these fields has to tell
+                                                ' the marker apart from a real value.
                                                 LoadItem.F2 = -1
                                             End If
                                             If valc > 2 Then
@@ -331,7 +331,7 @@ Public Class CLoadManager
                                             If valc > 2 Then
                                                 LoadItem.F9 = CSng(inp(valIdx + 4)) * m_model.UnitManager.ForceFactorIn / m_model.UnitManager.LengthFactorIn
                                             Else
-                                                LoadItem.F9 = -1
+                                                LoadItem.F9 = Single.NaN
                                             End If
                                         Case CLoadItemMember.LoadCategories.TRAP
                                             LoadItem.F10 = CSng(inp(valIdx + 2)) * m_model.UnitManager.ForceFactorIn / m_model.UnitManager.LengthFactorIn
@@ -396,17 +396,17 @@ Public Class CLoadManager
                                                     'FULL ELEM UNI PRES pr p1 p2
                                                     Case 3
                                                         loadtype = ElementLoadTypes.Concentrated
-                                                        refPt1.X = CSng(inp(z + 1))
-                                                        refPt1.Y = CSng(inp(z + 2))
+                                                        refPt1.X = m_model.UnitManager.LengthIn(inp(z + 1))
+                                                        refPt1.Y = m_model.UnitManager.LengthIn(inp(z + 2))
                                                         loadvalue = m_model.UnitManager.ForceIn(loadvalue)
                                                         lcase.LoadItems.Add(New CLoadItemElementOption2(loadtype, loadvalue, refPt1, refPt2, List))
                                                     'FULL ELEM UNI PRES pr p1 p2 p3 p4
                                                     Case 5
                                                         loadtype = ElementLoadTypes.Pressure
-                                                        refPt1.X = CSng(inp(z + 1))
-                                                        refPt1.Y = CSng(inp(z + 2))
-                                                        refPt2.X = CSng(inp(z + 3))
-                                                        refPt2.Y = CSng(inp(z + 4))
+                                                        refPt1.X = m_model.UnitManager.LengthIn(inp(z + 1))
+                                                        refPt1.Y = m_model.UnitManager.LengthIn(inp(z + 2))
+                                                        refPt2.X = m_model.UnitManager.LengthIn(inp(z + 3))
+                                                        refPt2.Y = m_model.UnitManager.LengthIn(inp(z + 4))
                                                         loadvalue = m_model.UnitManager.PressureIn(loadvalue)
                                                         lcase.LoadItems.Add(New CLoadItemElementOption2(loadtype, loadvalue, refPt1, refPt2, List))
 
@@ -445,17 +445,17 @@ Public Class CLoadManager
                                                         'PR dir pr p1 p2
                                                         Case 5
                                                             loadtype = ElementLoadTypes.Concentrated
-                                                            refPt1.X = CSng(inp(valIdx + 3))
-                                                            refPt1.Y = CSng(inp(valIdx + 4))
+                                                            refPt1.X = m_model.UnitManager.LengthIn(inp(valIdx + 3))
+                                                            refPt1.Y = m_model.UnitManager.LengthIn(inp(valIdx + 4))
                                                             loadvalue = m_model.UnitManager.ForceIn(loadvalue)
                                                             lcase.LoadItems.Add(New CLoadItemElementOption1(LoadDir, loadtype, loadvalue, refPt1, refPt2, List))
                                                         'PR dir pr p1 p2 p3 p4
                                                         Case 7
                                                             loadtype = ElementLoadTypes.Pressure
-                                                            refPt1.X = CSng(inp(valIdx + 3))
-                                                            refPt1.Y = CSng(inp(valIdx + 4))
-                                                            refPt2.X = CSng(inp(valIdx + 5))
-                                                            refPt2.Y = CSng(inp(valIdx + 6))
+                                                            refPt1.X = m_model.UnitManager.LengthIn(inp(valIdx + 3))
+                                                            refPt1.Y = m_model.UnitManager.LengthIn(inp(valIdx + 4))
+                                                            refPt2.X = m_model.UnitManager.LengthIn(inp(valIdx + 5))
+                                                            refPt2.Y = m_model.UnitManager.LengthIn(inp(valIdx + 6))
                                                             loadvalue = m_model.UnitManager.PressureIn(loadvalue)
                                                             lcase.LoadItems.Add(New CLoadItemElementOption1(LoadDir, loadtype, loadvalue, refPt1, refPt2, List))
 
@@ -864,12 +864,14 @@ Public Class CLoadManager
                                 '= > Y - > -Z
                                 'Therefore
                                 lmem.DirSpec = CLoadItemMember.DirSpecs.YGlobal
-                                ' Only the intensities F1, F5, F7, F8, F10 and F11 change sign.
-                                ' Positions along the member keep their values.
+                                ' Only the intensities F1, F5, F7, F8, F9, F10 and F11 change
+                                ' sign; F9's NaN marker stays NaN. Positions along the member
+                                ' keep their values.
                                 lmem.F1 = -lmem.F1
                                 lmem.F5 = -lmem.F5
                                 lmem.F7 = -lmem.F7
                                 lmem.F8 = -lmem.F8
+                                lmem.F9 = -lmem.F9
                                 lmem.F10 = -lmem.F10
                                 lmem.F11 = -lmem.F11
                         End Select
