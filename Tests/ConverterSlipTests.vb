@@ -1,11 +1,13 @@
 Imports System.IO
 Imports Staad2SESAMlib
 Imports TelreTia
+Imports Microsoft.CodeAnalysis
+Imports Microsoft.CodeAnalysis.VisualBasic
 Imports Xunit
 
 ''' <summary>
 ''' One test for each converter slip that was seen on valid STAAD input, grouped by the part it
-''' rests on: parse, units, loads and the GeniE script.
+''' rests on: parse, units, loads, the GeniE script and the README's library example.
 ''' </summary>
 Public Class ConverterSlipTests
     Private Const BASE As String =
@@ -178,5 +180,27 @@ ELEMENT PROPERTY
                 "CONSTANTS" & vbLf & "MATERIAL MySteel ALL" & vbLf, js, log)
         Assert.Contains("MYSTEEL = Material(", js)
         Assert.Contains("Bm1.material = MYSTEEL;", js)
+    End Sub
+
+    ' ---- README ----
+
+    <Fact>
+    Public Sub ReadmeLibraryExampleBuildsAndConvertsTheSampleModel()
+        Dim readme As String = IO.File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "README.md"))
+        Dim source As String = readme.Split({"```vb"}, StringSplitOptions.None)(1).Split({"```"}, StringSplitOptions.None)(0)
+        Dim sample As String = readme.Split({"A small model to try:"}, StringSplitOptions.None)(1).Split({"```"}, StringSplitOptions.None)(1).TrimStart()
+        Dim references = {GetType(Object), GetType(Microsoft.VisualBasic.Constants), GetType(CModel), GetType(Point3D)}.Select(Function(t) MetadataReference.CreateFromFile(t.Assembly.Location))
+        Dim compilation = VisualBasicCompilation.Create("Example", {VisualBasicSyntaxTree.ParseText(source)}, references, New VisualBasicCompilationOptions(OutputKind.ConsoleApplication))
+        Dim image As New MemoryStream
+        Dim result As Emit.EmitResult = compilation.Emit(image)
+        Assert.True(result.Success, String.Join(vbLf, result.Diagnostics))
+        Dim folder As String = Path.GetDirectoryName(WriteModel(sample, "frame.std")), before As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = folder
+        Try
+            Reflection.Assembly.Load(image.ToArray).EntryPoint.Invoke(Nothing, Nothing)
+        Finally
+            Environment.CurrentDirectory = before
+        End Try
+        Assert.Contains("AME_W14X90 = ", IO.File.ReadAllText(Path.Combine(folder, "frame.js")))
     End Sub
 End Class
