@@ -123,6 +123,8 @@ ELEMENT PROPERTY
         Assert.Equal(-100.0F, CType(items(0), CLoadItemElementOption2).Value, 2)
         Assert.Equal(-200.0F, CType(items(1), CLoadItemElementOption2).Value, 2)
         Assert.Equal(CLoadManager.ElementLoadTypes.Concentrated, CType(items(1), CLoadItemElementOption2).LoadType)
+        ' A point load without a direction acts normal to the plate: its local z
+        Assert.Contains("LLoad2 = PointLoad(LCase1, Point(3.00,0.00,3.00), 0, 0, -200, 0, 0, 0, Pl20.localSystem());", js)
     End Sub
 
     <Fact>

@@ -84,8 +84,8 @@ Public Class CLoadItemElementOption2
             ' LocalX unit from the centroid.
             Dim point As Point3D = element.Centroid.OffsetBy(element.LocalX * m_p1.X).OffsetBy(element.LocalY * m_p1.Y)
             ' Point coordinates are written with format F2, and the local system is appended after
-            ' the six load values.
-            sw.WriteLine(loadItemName & " = PointLoad(" & loadCaseName & ", " & point.Formatted("F2", True) & ", " & m_value.ToString & ", 0, 0, 0, 0, 0, " & element.LocalSystemGenieSyntax() & ");")
+            ' the six load values. Like the surface loads, the value acts along local z.
+            sw.WriteLine(loadItemName & " = PointLoad(" & loadCaseName & ", " & point.Formatted("F2", True) & ", 0, 0, " & m_value.ToString & ", 0, 0, 0, " & element.LocalSystemGenieSyntax() & ");")
         End If
     End Sub
 #End Region
