@@ -52,6 +52,17 @@ Public Class TelreTiaTests
     End Sub
 
     <Fact>
+    Public Sub VectorAngleOfUnitVectorWithItselfAndItsOpposite()
+        Dim u As New Vector3D(1, 0, 1)
+        u.Normalize()
+        Assert.Equal(0.0F, CLinAlg3D.VectorAngle(u, u))
+        Assert.Equal(CSng(Math.PI), CLinAlg3D.VectorAngle(u, u * -1))
+        Dim w As New Vector3D(1, 2, 3)
+        w.Normalize()
+        Assert.True(CLinAlg3D.VectorsAreParallel(w, w, False))
+    End Sub
+
+    <Fact>
     Public Sub TransformationForwardAndBack()
         Dim trafo As New CTrafoFromTo(New Vector3D(1, 0, 0), New Vector3D(0, 1, 0), New Vector3D(0, 0, 1), New Vector3D(0, 1, 0), New Vector3D(-1, 0, 0), New Vector3D(0, 0, 1))
         Dim moved As Point3D = trafo.TransformForward(New Point3D(1, 2, 3))

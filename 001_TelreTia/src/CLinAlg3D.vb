@@ -664,10 +664,10 @@ Public Class CLinAlg3D
     If Math.Abs(Math.Abs(lun) - 1.0F) > 0.000001F Then
       ' Atan(-x/Sqrt(1-x²)) + PI/2 equals Acos(x). For example, lun = 0.5 gives -0.5236 + 1.5708 =
       ' 1.0472 rad (60°). The else branch keeps the Sqrt away from zero when |lun| is within 1e-6
-      ' of 1.
+      ' of 1: a dot product near +1 is an angle of 0, one near -1 an angle of PI.
       Return CSng(Atan(-lun / Sqrt(-lun * lun + 1)) + m_PI_HALF)
     Else
-      If lun = 1 Then
+      If lun > 0 Then
         Return 0
       Else
         Return CSng(PI)
