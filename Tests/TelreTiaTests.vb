@@ -45,9 +45,13 @@ Public Class TelreTiaTests
         Assert.True(p.Equals(New Point3D(1, 1, 0)))
         Assert.Equal(0.25F, t1, 4)
         Assert.Equal(0.5F, t2, 4)
-        ' Parallel lines: no point is computed
-        p = CLinAlg3D.IntersectionLineLine(New Point3D(5, 1, 0), New Point3D(7, 1, 0), New Point3D(5, 3, 0), New Point3D(7, 3, 0), 0)
+        ' Parallel lines: no point is computed, and the caller's status says so
+        Dim status As Integer = 0
+        p = CLinAlg3D.IntersectionLineLine(New Point3D(5, 1, 0), New Point3D(7, 1, 0), New Point3D(5, 3, 0), New Point3D(7, 3, 0), status)
         Assert.True(p.IsEmpty)
+        Assert.Equal(1, status)
+        CLinAlg3D.IntersectionLineLine(New Point3D(0, 0, 0), New Point3D(4, 4, 0), New Point3D(0, 2, 0), New Point3D(2, 0, 0), status)
+        Assert.Equal(0, status)
         Assert.Equal(1.0F, CLinAlg3D.DistanceLineLine(New Point3D(0, 0, 0), New Point3D(1, 0, 0), New Point3D(0, 0, 1), New Point3D(0, 1, 1)), 4)
     End Sub
 
@@ -72,11 +76,12 @@ Public Class TelreTiaTests
 
     <Fact>
     Public Sub StreamReaderReadsLinesAndResets()
-        Dim file As String = WriteModel("ab" & vbCrLf & "cd" & vbCrLf, "lines.txt")
+        Dim file As String = WriteModel("ab" & vbCrLf & "cd" & vbCrLf & "αω€" & vbCrLf, "lines.txt")
         Using sr As New COSStreamReader(file)
             Assert.Equal("ab", sr.ReadLine)
             Assert.Equal(4, sr.Position)
             Assert.Equal("cd", sr.ReadLine)
+            Assert.Equal("αω€", sr.ReadLine)
             Assert.True(sr.EndOfStream)
             sr.ResetPos(4)
             Assert.Equal("cd", sr.ReadLine)

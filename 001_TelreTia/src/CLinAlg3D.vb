@@ -436,7 +436,7 @@ Public Class CLinAlg3D
   ''' <param name="t2">t2 = IntersectionPoint= p3+t2*(p4-p3) relative to line segment p3-p4</param>
   ''' <returns>Intersection point as Point3D object</returns>
   Public Shared Function IntersectionLineLine(ByVal p1 As Point3D, ByVal p2 As Point3D, _
-       ByVal p3 As Point3D, ByVal p4 As Point3D, ByVal Status As Integer, _
+       ByVal p3 As Point3D, ByVal p4 As Point3D, ByRef Status As Integer, _
        Optional ByVal boolReturnParameters As Boolean = False, _
        Optional ByRef t1 As Single = 0.0F, Optional ByRef t2 As Single = 0.0F) As Point3D
     Status = 0
@@ -478,9 +478,9 @@ Public Class CLinAlg3D
 
       InvertMatrix(mat, inv, parallels)
 
-      Status = CInt(parallels)
+      Status = CInt(Not parallels)
 
-      If Not Status = 0 Then
+      If Status = 0 Then
         Dim tmpV As Single = inv(1, 1) * v1 + inv(1, 2) * v2
 
         Dim candidateA As Point3D = p1.OffsetBy(vecV1.Scaled(tmpV))
@@ -842,13 +842,13 @@ Public Class COSStreamReader
   ''' must test EndOfStream to stop reading.
   ''' </summary>
   Public Overrides Function ReadLine() As String
-    Dim c As Char ' Chr(int)
+    Dim c As Char ' ChrW(int)
     Dim i As Integer ' result of reader.read()
     Dim str As New System.Text.StringBuilder()
 
     i = MyBase.Read()
     While i <> -1
-      c = Chr(i)
+      c = ChrW(i)
       m_position += 1
 
       If IsFeed(i) Then
@@ -908,7 +908,7 @@ Public Class CPicToBitmap
     g2.ReleaseHdc(C)
     g1.Dispose()
     g2.Dispose()
-    g2.Dispose()
+    Bmp.Dispose()
 
     Return copyRect
 

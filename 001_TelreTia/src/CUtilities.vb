@@ -369,7 +369,9 @@ Public Class CUtilities
 		Dim dimInner As Size = GetWindowBorderWidths(pic.BorderStyle)
 		Dim nWidthClient As Integer = pic.ClientSize.Width
 		Dim nHeightClient As Integer = pic.ClientSize.Height
-		Dim b As New Bitmap(nWidthClient, nHeightClient, pic.CreateGraphics)
+		Dim gPic As Graphics = pic.CreateGraphics
+		Dim b As New Bitmap(nWidthClient, nHeightClient, gPic)
+		gPic.Dispose()
 		Dim g As Graphics = Graphics.FromImage(b)
 		Dim picToBitmap As New CPicToBitmap
 		With g
@@ -379,6 +381,7 @@ Public Class CUtilities
 			' The picture is drawn before the border, so the 4-pixel black frame sits on top of
 			' it.
 			.DrawImage(bm, pt)
+			bm.Dispose()
 			Dim r As Rectangle = pic.ClientRectangle
 			r.Offset(-1, -1)
 			Using myPen As New Pen(Color.Black, 4.0F)
