@@ -72,6 +72,9 @@ INSERT INTO [C Shapes] VALUES ('C10X20', 10.0);"
         Dim db As CStaadSectionDBItemInfo = CDBUtilities.GetDBInfoItemByCountryAdjective(items, "american")
         Assert.Same(items("AMERICAN"), db)
         Assert.Null(CDBUtilities.GetDBInfoItemByCountryAdjective(items, "BRITISH"))
+        ' A database without a country adjective ahead of the one asked for
+        Dim withOther As New Dictionary(Of String, CStaadSectionDBItemInfo) From {{"OTHER", New CStaadSectionDBItemInfo(Nothing, "OTHER", New Dictionary(Of String, String), Nothing, 0)}, {"AMERICAN", db}}
+        Assert.Same(db, CDBUtilities.GetDBInfoItemByCountryAdjective(withOther, "AMERICAN"))
         Assert.Equal("C Shapes", CDBUtilities.GetTableParentTableNameFromItemName(db, "c10x20"))
         Assert.Null(CDBUtilities.GetTableParentTableNameFromItemName(db, "W99X999"))
     End Sub
@@ -102,6 +105,29 @@ INSERT INTO [C Shapes] VALUES ('C10X20', 10.0);"
             Assert.Equal("W12X26", Member(Of ListView)(form, "lvwItemNames").Items(0).Text)
             Dim details As ListViewItem = Member(Of ListView)(form, "lvwItemDetails").Items(1)
             Assert.Equal({"D", "12.2", "IN"}, details.SubItems.Cast(Of ListViewItem.ListViewSubItem).Take(3).Select(Function(s) s.Text))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BrowsingAnotherFolderListsOnlyItsDatabases()
+        Dim first As FileInfo = MakeDatabase(), second As FileInfo = MakeDatabase()
+        Dim timer As New Timer With {.Interval = 300}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) Not TypeOf o Is frmSectionManager).ToList
+                                       f.DialogResult = DialogResult.OK
+                                   Next
+                               End Sub
+        Using form As New frmSectionManager
+            form.Show()
+            timer.Start()
+            For Each fi As FileInfo In {first, second}
+                ChDir(fi.DirectoryName)
+                CallPrivate(form, "btnDBLocation_Click", form, EventArgs.Empty)
+            Next
+            timer.Stop()
+            Assert.Equal(second.DirectoryName, Member(Of TextBox)(form, "txtDBLocation").Text)
+            Assert.Equal(1, Member(Of ListView)(form, "lvwDBNames").Items.Count)
+            Assert.Equal(second.FullName, Member(Of Dictionary(Of String, CStaadSectionDBItemInfo))(form, "m_DBItems")("AMERICAN").DBFileInfo.FullName)
         End Using
     End Sub
 

@@ -91,7 +91,7 @@ Public Class CDBUtilities
                     Return item
                 End If
             Else
-                Return Nothing
+                Continue For
             End If
         Next
         Return Nothing
@@ -116,7 +116,7 @@ Public Class CDBUtilities
     End Function
     ''' <summary>
     ''' Adds one entry to dbItems keyed by dbName; a name already present throws. The connection is
-    ''' closed only when every step succeeds.
+    ''' closed also when a step fails.
     ''' </summary>
     Public Shared Sub CollectDBInfo(connectionStr As String, dbName As String, ByVal fi As System.IO.FileInfo, ByRef dbItems As Dictionary(Of String, CStaadSectionDBItemInfo))
         'Collect info about the table and the DB
@@ -133,79 +133,84 @@ Public Class CDBUtilities
 
         dbConn = New OleDbConnection(connectionStr & fi.FullName)
         dbConn.Open()
+        Try
 
-        'Get DBinfo
-        sqlQuery = "SELECT * FROM [DBInfo]"
-        dbComm = New OleDbCommand(sqlQuery, dbConn)
-        dbReader = dbComm.ExecuteReader()
-        DBInfoItems = New Dictionary(Of String, String)
-        FieldNames = CDBUtilities.GetFieldNamesFromSchema(dbReader.GetSchemaTable)
-
-        While dbReader.Read
-            For fNameIx As Integer = 0 To dbReader.FieldCount - 1
-                ' A null field ends reading of that row, so later fields of the row are dropped.
-                If Information.IsDBNull(dbReader.Item(fNameIx)) Then
-                    'Madonna! DBInfo should always be filled in 100%
-                    Exit For
-                Else
-                    ' Keys are stored in upper case so lookups must upper-case the key, as
-                    ' GetDBInfoItemByCountryAdjective does. A repeated field name across rows
-                    ' throws.
-                    DBInfoItems.Add(FieldNames.Item(fNameIx).ToUpper, CType(dbReader.Item(fNameIx), String))
-                End If
-            Next fNameIx
-        End While
-
-        '1) Sections may reference different tables "Field Units"
-        sqlQuery = "SELECT * FROM [Field Units]"
-        dbComm = New OleDbCommand(sqlQuery, dbConn)
-        dbReader = dbComm.ExecuteReader()
-        refTablesCount = 0
-        While dbReader.Read()
-            ' Counts every row, including those skipped below for a missing table.
-            refTablesCount += 1
-            Dim unitsOk As Boolean = True
-            Dim parentTable As String = Nothing
-            Dim fieldUnits As New List(Of String)
-            For fieldIx As Integer = 0 To dbReader.FieldCount - 1
-                If fieldIx = 0 Then
-                    ' Column 0 holds the table name; the remaining columns hold its units up to
-                    ' the first null.
-                    parentTable = CType(dbReader.Item(fieldIx), String)
-                    If Not CDBUtilities.DoesTableExist(dbConn, parentTable) Then
-                        unitsOk = False 'If table refers to a non-existing table
-                        RaiseEvent ShowInfo("Table [" & parentTable & "] in DB [" & dbName & "] not found!")
-                        Exit For
-                    End If
-                Else
-                    If Information.IsDBNull(dbReader.Item(fieldIx)) Then
-                        Exit For
-                    Else
-                        fieldUnits.Add(CType(dbReader.Item(fieldIx), String))
-                    End If
-                End If
-            Next fieldIx
-            If unitsOk Then 'Only add if parent table exist! Avoid referencing table inside another table
-                ' A table listed twice in [Field Units] throws here.
-                refTableFieldUnits.Add(parentTable, New CTableInfoItem(dbName, parentTable, fieldUnits))
-            End If
-        End While
-
-        'We need to collect field name too
-        For Each infoItem As CTableInfoItem In refTableFieldUnits.Values
-            sqlQuery = "SELECT * FROM [" & infoItem.Name & "]"
+            'Get DBinfo
+            sqlQuery = "SELECT * FROM [DBInfo]"
             dbComm = New OleDbCommand(sqlQuery, dbConn)
             dbReader = dbComm.ExecuteReader()
-            refTableFieldUnits.Item(infoItem.Name).FieldNames = GetFieldNamesFromSchema(dbReader.GetSchemaTable)
-            Dim recordCount As Integer = 0
-            ' The reader gives no row count, so rows are counted by reading them all.
+            DBInfoItems = New Dictionary(Of String, String)
+            FieldNames = CDBUtilities.GetFieldNamesFromSchema(dbReader.GetSchemaTable)
+
             While dbReader.Read
-                recordCount += 1
+                For fNameIx As Integer = 0 To dbReader.FieldCount - 1
+                    ' A null field ends reading of that row, so later fields of the row are dropped.
+                    If Information.IsDBNull(dbReader.Item(fNameIx)) Then
+                        'Madonna! DBInfo should always be filled in 100%
+                        Exit For
+                    Else
+                        ' Keys are stored in upper case so lookups must upper-case the key, as
+                        ' GetDBInfoItemByCountryAdjective does. A repeated field name across rows
+                        ' throws.
+                        DBInfoItems.Add(FieldNames.Item(fNameIx).ToUpper, CType(dbReader.Item(fNameIx), String))
+                    End If
+                Next fNameIx
             End While
-            infoItem.RowCount = recordCount
-        Next
-        dbReader.Close()
-        dbConn.Close()
+            dbReader.Close()
+
+            '1) Sections may reference different tables "Field Units"
+            sqlQuery = "SELECT * FROM [Field Units]"
+            dbComm = New OleDbCommand(sqlQuery, dbConn)
+            dbReader = dbComm.ExecuteReader()
+            refTablesCount = 0
+            While dbReader.Read()
+                ' Counts every row, including those skipped below for a missing table.
+                refTablesCount += 1
+                Dim unitsOk As Boolean = True
+                Dim parentTable As String = Nothing
+                Dim fieldUnits As New List(Of String)
+                For fieldIx As Integer = 0 To dbReader.FieldCount - 1
+                    If fieldIx = 0 Then
+                        ' Column 0 holds the table name; the remaining columns hold its units up to
+                        ' the first null.
+                        parentTable = CType(dbReader.Item(fieldIx), String)
+                        If Not CDBUtilities.DoesTableExist(dbConn, parentTable) Then
+                            unitsOk = False 'If table refers to a non-existing table
+                            RaiseEvent ShowInfo("Table [" & parentTable & "] in DB [" & dbName & "] not found!")
+                            Exit For
+                        End If
+                    Else
+                        If Information.IsDBNull(dbReader.Item(fieldIx)) Then
+                            Exit For
+                        Else
+                            fieldUnits.Add(CType(dbReader.Item(fieldIx), String))
+                        End If
+                    End If
+                Next fieldIx
+                If unitsOk Then 'Only add if parent table exist! Avoid referencing table inside another table
+                    ' A table listed twice in [Field Units] throws here.
+                    refTableFieldUnits.Add(parentTable, New CTableInfoItem(dbName, parentTable, fieldUnits))
+                End If
+            End While
+
+            'We need to collect field name too
+            For Each infoItem As CTableInfoItem In refTableFieldUnits.Values
+                sqlQuery = "SELECT * FROM [" & infoItem.Name & "]"
+                dbComm = New OleDbCommand(sqlQuery, dbConn)
+                dbReader.Close()
+                dbReader = dbComm.ExecuteReader()
+                refTableFieldUnits.Item(infoItem.Name).FieldNames = GetFieldNamesFromSchema(dbReader.GetSchemaTable)
+                Dim recordCount As Integer = 0
+                ' The reader gives no row count, so rows are counted by reading them all.
+                While dbReader.Read
+                    recordCount += 1
+                End While
+                infoItem.RowCount = recordCount
+            Next
+            dbReader.Close()
+        Finally
+            dbConn.Close()
+        End Try
         dbItems.Add(dbName, New CStaadSectionDBItemInfo(fi, dbName, DBInfoItems, refTableFieldUnits, refTablesCount))
     End Sub
     Public Shared Function GetFieldNamesFromSchema(schemaTable As DataTable, Optional ByVal key As String = "ColumnName") As List(Of String)
@@ -220,28 +225,31 @@ Public Class CDBUtilities
     Public Shared Function GetDBItems(ByVal connectionStr As String, ByVal dbPath As String, ByVal tblName As String, ByVal fieldName As String) As List(Of String)
         Dim aConnection As New OleDbConnection(connectionStr & dbPath)
         aConnection.Open()
-        Dim aCommand As OleDbCommand
-        Dim aDataReader As OleDbDataReader
-        ' fieldName goes in without brackets, so a name with spaces must be passed already
-        ' bracketed.
-        Dim sqlStatement As String = "SELECT " & fieldName & " FROM [" & tblName & "]"
-        aCommand = New OleDbCommand(sqlStatement, aConnection)
-        aDataReader = aCommand.ExecuteReader()
-        Dim rtnValue As New List(Of String)
-        Dim i As Integer
-        While aDataReader.Read
-            For i = 0 To aDataReader.FieldCount - 1
-                ' A null field ends reading of the current row only.
-                If Information.IsDBNull(aDataReader.Item(i)) Then
-                    Exit For
-                Else
-                    rtnValue.Add(CType(aDataReader.Item(i), String))
-                End If
-            Next
-        End While
-        aDataReader.Close()
-        aConnection.Close()
-        Return rtnValue
+        Try
+            Dim aCommand As OleDbCommand
+            Dim aDataReader As OleDbDataReader
+            ' fieldName goes in without brackets, so a name with spaces must be passed already
+            ' bracketed.
+            Dim sqlStatement As String = "SELECT " & fieldName & " FROM [" & tblName & "]"
+            aCommand = New OleDbCommand(sqlStatement, aConnection)
+            aDataReader = aCommand.ExecuteReader()
+            Dim rtnValue As New List(Of String)
+            Dim i As Integer
+            While aDataReader.Read
+                For i = 0 To aDataReader.FieldCount - 1
+                    ' A null field ends reading of the current row only.
+                    If Information.IsDBNull(aDataReader.Item(i)) Then
+                        Exit For
+                    Else
+                        rtnValue.Add(CType(aDataReader.Item(i), String))
+                    End If
+                Next
+            End While
+            aDataReader.Close()
+            Return rtnValue
+        Finally
+            aConnection.Close()
+        End Try
     End Function
 
     ''' <summary>
@@ -251,31 +259,34 @@ Public Class CDBUtilities
     Public Shared Function GetDBFieldValues(ByVal connectionStr As String, ByVal dbPath As String, ByVal tblName As String, ByVal fieldName As String) As List(Of String)
         Dim aConnection As New OleDbConnection(connectionStr & dbPath)
         aConnection.Open()
-        Dim aCommand As OleDbCommand
-        Dim aDataReader As OleDbDataReader
-        Dim sqlStatement As String = "SELECT * FROM [" & tblName & "] WHERE StaadName=?"
-        aCommand = New OleDbCommand(sqlStatement, aConnection)
-        ' OLE DB binds "?" by position, so the parameter name is ignored; Nothing matches only an
-        ' empty StaadName.
-        aCommand.Parameters.AddWithValue("@StaadName", If(fieldName, String.Empty))
-        aDataReader = aCommand.ExecuteReader()
-        Dim rtnValue As New List(Of String)
-        Dim j, k As Integer
+        Try
+            Dim aCommand As OleDbCommand
+            Dim aDataReader As OleDbDataReader
+            Dim sqlStatement As String = "SELECT * FROM [" & tblName & "] WHERE StaadName=?"
+            aCommand = New OleDbCommand(sqlStatement, aConnection)
+            ' OLE DB binds "?" by position, so the parameter name is ignored; Nothing matches only an
+            ' empty StaadName.
+            aCommand.Parameters.AddWithValue("@StaadName", If(fieldName, String.Empty))
+            aDataReader = aCommand.ExecuteReader()
+            Dim rtnValue As New List(Of String)
+            Dim j, k As Integer
 
-        While aDataReader.Read
-            j = 0
-            For k = 0 To aDataReader.FieldCount - 1
-                If Information.IsDBNull(aDataReader.Item(k)) Then
-                    Exit For
-                Else
-                    rtnValue.Add(aDataReader.Item(k).ToString)
-                    j += 1
-                End If
-            Next
-        End While
-        aDataReader.Close()
-        aConnection.Close()
-        Return rtnValue
+            While aDataReader.Read
+                j = 0
+                For k = 0 To aDataReader.FieldCount - 1
+                    If Information.IsDBNull(aDataReader.Item(k)) Then
+                        Exit For
+                    Else
+                        rtnValue.Add(aDataReader.Item(k).ToString)
+                        j += 1
+                    End If
+                Next
+            End While
+            aDataReader.Close()
+            Return rtnValue
+        Finally
+            aConnection.Close()
+        End Try
     End Function
 
     Public Shared Function DoesTableExist(connection As OleDbConnection, tableName As String) As Boolean

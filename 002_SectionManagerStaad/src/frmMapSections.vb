@@ -147,7 +147,7 @@ Public Class frmMapSections
 
                         lvwItem.BackColor = Color.LightPink
 
-                        unknownTables += 1
+                        unknownTables += tableSet.Value.Count
                 End Select
 
                 ' The row text may be only the first part of the name, so the full key is kept

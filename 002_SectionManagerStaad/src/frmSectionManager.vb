@@ -79,12 +79,26 @@ Public Class frmSectionManager
 
     End Sub
 
+    ''' <summary>
+    ''' The handler that SetupGUI added to the shared event goes with the form, so a closed form is
+    ''' not kept alive by it.
+    ''' </summary>
+    Private Sub frmSectionManager_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        RemoveHandler CDBUtilities.ShowInfo, AddressOf ShowInfo
+    End Sub
+
     Private Sub btnDBLocation_Click(sender As Object, e As EventArgs) Handles btnDBLocation.Click
         Dim folder As String = CUtilities.GetFolder(CurDir(), False, Environment.SpecialFolder.MyComputer, "")
         ' In VB an empty string also compares equal to Nothing, so an empty result is ignored as
         ' well.
         If folder <> Nothing Then
             txtDBLocation.Text = folder
+            ' The databases of a folder read before, and the lists shown from them, are dropped.
+            lvwDBNames.Items.Clear()
+            lvwTableNames.Items.Clear()
+            lvwItemNames.Items.Clear()
+            lvwItemDetails.Items.Clear()
+            m_DBItems.Clear()
             Application.DoEvents()
             Dim di As New IO.DirectoryInfo(folder)
             Dim files As IO.FileInfo() = di.GetFiles("*.mdb", IO.SearchOption.TopDirectoryOnly)
@@ -141,6 +155,7 @@ Public Class frmSectionManager
                 For Each tableinfoitem As CTableInfoItem In m_DBItems(m_curDBName).TableInfoItems.Values
                     Dim item As ListViewItem = .Items.Add(tableinfoitem.Name)
                 Next
+                .ResumeLayout()
                 lblTableNames.Text = "Tables (" & m_DBItems(m_curDBName).TableInfoItems.Count.ToString & "):"
                 Try
                     If .Items.Count > 0 Then
