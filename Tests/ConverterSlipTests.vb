@@ -38,10 +38,14 @@ ELEMENT PROPERTY
     <Fact>
     Public Sub GroupNamesAreStoredAsTheyAreLookedUp()
         Dim js As String = Nothing, log As String = Nothing
-        Dim model As CModel = Convert("START GROUP DEFINITION" & vbLf & "MEMBER" & vbLf & "_COLS 2 3" & vbLf & "_SLAB 1" & vbLf & "END GROUP DEFINITION" & vbLf &
-                                      "MEMBER PROPERTY AMERICAN" & vbLf & "_COLS TABLE ST W14X90" & vbLf, js, log)
+        Dim model As CModel = Convert("START GROUP DEFINITION" & vbLf & "MEMBER" & vbLf & "_COLS 2 3" & vbLf & "_SLAB 1" & vbLf & "_LONG 1 -" & vbLf & "4" & vbLf & "END GROUP DEFINITION" & vbLf &
+                                      "MEMBER PROPERTY AMERICAN" & vbLf & "_COLS TABLE ST W14X90" & vbLf & "4 TAB ST W12X26" & vbLf, js, log)
         Assert.True(model.Groups.HasGroup("_COLS"))
         Assert.True(model.Groups.HasGroup("_SLAB"))
+        ' A group line continued with " -" holds the items of both lines
+        Assert.Equal({1, 4}, model.Groups.Groups("_LONG").Items.Select(Function(item) item.Index))
+        ' TAB is short for TABLE
+        Assert.Equal("AMERICAN@TABLE@ST@W12X26", CType(model.Elements(4), CMember).Section.Name)
         Assert.Equal("AMERICAN@TABLE@ST@W14X90", CType(model.Elements(3), CMember).Section.Name)
         Assert.Contains("Bm2.section = AME_W14X90;", js)
     End Sub
@@ -65,9 +69,10 @@ ELEMENT PROPERTY
     <Fact>
     Public Sub BetaForAllLeavesTheConstantsBlockOpen()
         Dim js As String = Nothing, log As String = Nothing
-        Dim model As CModel = Convert("CONSTANTS" & vbLf & "BETA 90 ALL" & vbLf & "MATERIAL STEEL ALL" & vbLf, js, log)
+        Dim model As CModel = Convert("CONSTANTS" & vbLf & "BETA 90 ALL" & vbLf & "BETA 45 RANGLE MEMBER 2" & vbLf & "MATERIAL STEEL ALL" & vbLf, js, log)
         Assert.DoesNotContain("Not recognized", log)
         Assert.Equal(90.0F, CType(model.Elements(1), CMember).BetaAngle)
+        Assert.Equal(45.0F, CType(model.Elements(2), CMember).BetaAngle)
         Assert.Equal("STEEL", model.Elements(20).MaterialName)
     End Sub
 
@@ -77,6 +82,34 @@ ELEMENT PROPERTY
         Dim model As CModel = Convert("LOAD 1" & vbLf & "JOINT LOAD" & vbLf & "2 FX 10" & vbLf, js, log)
         Assert.DoesNotContain("ERR", log)
         Assert.Contains("OK: LOAD 1", log)
+    End Sub
+
+    <Fact>
+    Public Sub GeneratedJointListHoldsTheJointsAlongTheSpan()
+        Dim file As String = Nothing
+        Dim model As CModel = ParseModel(BASE & "JOINT COORDINATES" & vbLf & "6 2 0 0" & vbLf & "LOAD 1" & vbLf & "JOINT LOAD" & vbLf & "1 TO 2 GEN FX 10" & vbLf & "LOAD 2" & vbLf & "FINISH" & vbLf, file)
+        Assert.Equal({1, 2, 6}, CType(model.LoadManager.LoadCases(1).LoadItems(0), CLoadItemJoint).TargetItems)
+    End Sub
+
+    <Fact>
+    Public Sub OrthotropicMaterialKeepsItsDampingBesideFlexiSteel()
+        Dim file As String = Nothing
+        Dim model As CModel = ParseModel(BASE & "DEFINE MATERIAL START" & vbLf & "2DORTHOTROPIC ORTHO" & vbLf & "E 2E8 1E8" & vbLf & "POISSON 0.3" & vbLf & "DAMP 0.05" & vbLf & "DENSITY 78" & vbLf & "END DEFINE MATERIAL" & vbLf &
+                                         "CONSTANTS" & vbLf & "MATERIAL ORTHO MEMBER 1" & vbLf & "MATERIAL STEEL MEMBER 2" & vbLf & "E 1E8 MEMBER 2" & vbLf & "FINISH" & vbLf, file)
+        Dim ortho As CMaterialOrthotropic = CType(model.Materials.Materials("ORTHO"), CMaterialOrthotropic)
+        Assert.Equal(0.05F, ortho.CDamp)
+        Assert.Equal(7954.0F, ortho.Density, 0)
+        Dim used As Dictionary(Of String, CMaterialBase) = model.Materials.GetReferencedMaterials(0)
+        Assert.Equal({"ORTHO", model.Elements(2).MaterialName}, used.Keys)
+    End Sub
+
+    <Fact>
+    Public Sub SectionsOfUserAndEuropeanTablesAreWrittenWhole()
+        Dim js As String = Nothing, log As String = Nothing
+        Dim model As CModel = Convert("START USER TABLE" & vbLf & "TABLE 1" & vbLf & "ISECTION" & vbLf & "IS1" & vbLf & "0.4 0.01 0.4 0.2 0.02 0.2 0.02 0.004 0.004 0.0001" & vbLf & "END" & vbLf &
+                                      "MEMBER PROPERTY AMERICAN" & vbLf & "1 UPTABLE 1 IS1" & vbLf & "MEMBER PROPERTY EUROPEAN" & vbLf & "2 TABLE ST SHS40X3" & vbLf, js, log)
+        Assert.Contains(" = ISection(0.4, 0.2, 0.01, 0.02);", js)
+        Assert.Contains(" = PipeSection(0.04, 0.003);", js)
     End Sub
 
     <Fact>
@@ -113,6 +146,13 @@ ELEMENT PROPERTY
     End Sub
 
     ' ---- loads ----
+
+    <Fact>
+    Public Sub SelfWeightOnAListKeepsItsDirectionAndFactor()
+        Dim js As String = Nothing, log As String = Nothing
+        Convert("LOAD 1" & vbLf & "SELFWEIGHT X -2 LIST 1 2" & vbLf & "LOAD 2" & vbLf, js, log)
+        Assert.Contains("LCase1.setAcceleration(Vector3d(-19.6133, 0, 0));", js)
+    End Sub
 
     <Fact>
     Public Sub PressureWithoutDirectionReadsItsValue()

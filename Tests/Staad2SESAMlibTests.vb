@@ -83,17 +83,30 @@ Public Class Staad2SESAMlibTests
     <Fact>
     Public Sub PreFIXFileListsPointsLinesSurfacesAndSets()
         Dim file As String = Nothing
-        Dim model As CModel = ParseModel(FRAME.Replace("CONSTANTS", "START GROUP DEFINITION" & vbLf & "MEMBER" & vbLf & "_COLS 1 3" & vbLf & "END GROUP DEFINITION" & vbLf & "CONSTANTS"), file)
+        Dim model As CModel = ParseModel(FRAME.Replace("CONSTANTS", "START GROUP DEFINITION" & vbLf & "MEMBER" & vbLf & "_COLS 1 3" & vbLf & "ELEMENT" & vbLf & "_PLATE 10" & vbLf & "END GROUP DEFINITION" & vbLf & "CONSTANTS"), file)
         Dim fix As String = Path.ChangeExtension(file, ".txt")
-        model.WritePreFIXFile(fix)
+        ' Numbers are written with a decimal point also where the machine's culture uses a comma
+        Dim before As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            model.WritePreFIXFile(fix)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = before
+        End Try
         Dim lines As String() = IO.File.ReadAllLines(fix)
         Assert.Equal("[Format1]", lines(0))
         Assert.Equal("[Coordinates:6]", lines(1))
         Assert.Equal("P2,0.000000E+000,3.000000E+003,0.000000E+000", lines(3))
         Assert.Contains("[Lines:7]", lines)
         Assert.Contains("S10,1,0.02,9,1", lines)
+        ' The plate's segments name its edge lines L4 to L7, from node 2 (internal 2) on
+        Assert.Contains("L4,2,1", lines)
         Assert.Contains("[Set #1:2]", lines)
+        Assert.Equal({"[Set #2:1]", "_PLATE", "S10,4"}, lines.SkipWhile(Function(l) l <> "[Set #2:1]").Take(3))
         Assert.Equal("[eof]", lines.Last)
+        ' A group that names a missing member fails the export instead of leaving a cut file
+        model = ParseModel(FRAME.Replace("CONSTANTS", "START GROUP DEFINITION" & vbLf & "MEMBER" & vbLf & "_COLS 1 99" & vbLf & "END GROUP DEFINITION" & vbLf & "CONSTANTS"), file)
+        Assert.Throws(Of KeyNotFoundException)(Sub() model.WritePreFIXFile(fix))
     End Sub
 
     <Fact>

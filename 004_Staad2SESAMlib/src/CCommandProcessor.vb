@@ -646,7 +646,7 @@ Public Class CCommandProcessor
                     ' instead of 2.
                     If InStr(1, strAtoms(2), "ANG") = 1 Then
                         intAtomIndexBetaTarget = 3
-                    ElseIf InStr(1, strAtoms(1), "RAN") = 1 Then
+                    ElseIf InStr(1, strAtoms(2), "RAN") = 1 Then
                         intAtomIndexBetaTarget = 3
                     Else
                         intAtomIndexBetaTarget = 2

@@ -69,8 +69,8 @@ Public Class CGroups
                         ' The key is upper case, matching the lookup in HasGroup.
                         m_groups.Add(groupName.ToUpper, group)
                     End If
-                    ' Removing the name text leaves only the item list.
-                    tokenB = New Text.StringBuilder(Replace(records(i), tokens(0), "", 1, -1, vbBinaryCompare).Trim)
+                    ' Removing the name text and a continuation token leaves only the item list.
+                    tokenB = New Text.StringBuilder(m_model.Parser.ParseUtilities.StripContinuationTokens(Replace(records(i), tokens(0), "", 1, -1, vbBinaryCompare).Trim))
                     ' Test for continuation:
                     Do While m_model.Parser.ParseUtilities.IsContinuationRecord(records(i), " -")
                         ' Continuation lines are consumed here, so the outer loop does not read

@@ -62,7 +62,7 @@ Public Class CLoadManager
                             loadType = LoadTypes.Live
                         ElseIf InStr(1, inp(3), "ROOF") = 1 Then
                             loadType = LoadTypes.RoofLive
-                        ElseIf InStr(1, inp(3), "WIND") = 1 Then
+                        ElseIf InStr(1, inp(3), "WIND") = 1 AndAlso InStr(1, inp(3), "WINDONICE") <> 1 Then
                             loadType = LoadTypes.Wind
                         ElseIf InStr(1, inp(3), "SEISMIC") = 1 Then
                             loadType = LoadTypes.Seismic
@@ -601,8 +601,8 @@ Public Class CLoadManager
                                         Exit For
                                     End If
                                 Next
-                                ' When LIST is present, the tokens before it are not read.
-                                ' Direction and factor stay at their defaults, Y and -1.
+                                ' When LIST is present, only the tokens before it give the
+                                ' direction and factor.
                                 If LIST_start > 0 Then
                                     ' The upper bound Length - LIST_start - 2 sizes the buffer to
                                     ' exactly the tokens after LIST. Example: "SELFWEIGHT Y -1
@@ -615,37 +615,37 @@ Public Class CLoadManager
                                         Idx += 1
                                     Next
                                     List = m_parseUtil.ExpandInputList(listbuff, CGroup.EntityTypes.Member Or CGroup.EntityTypes.Shell, Nothing, -1, True)
-                                Else
-                                    'get global direction
-                                    If inp.Length = 3 Then
-                                        If InStr(1, inp(1), "X") = 1 Then
-                                            direction = CLoadManager.LoadDirections.X
-                                        ElseIf InStr(1, inp(1), "Y") = 1 Then
-                                            direction = CLoadManager.LoadDirections.Y
-                                        ElseIf InStr(1, inp(1), "Z") = 1 Then
-                                            direction = CLoadManager.LoadDirections.Z
-                                        Else
-                                            Return CParser.ParsingOutcomeTypes.ParseFailed
-                                        End If
+                                    ReDim Preserve inp(LIST_start - 1)
+                                End If
+                                'get global direction
+                                If inp.Length = 3 Then
+                                    If InStr(1, inp(1), "X") = 1 Then
+                                        direction = CLoadManager.LoadDirections.X
+                                    ElseIf InStr(1, inp(1), "Y") = 1 Then
+                                        direction = CLoadManager.LoadDirections.Y
+                                    ElseIf InStr(1, inp(1), "Z") = 1 Then
+                                        direction = CLoadManager.LoadDirections.Z
+                                    Else
+                                        Return CParser.ParsingOutcomeTypes.ParseFailed
+                                    End If
 
-                                        'get factor
-                                        If IsNumeric(inp(2)) Then
-                                            factor = CSng(inp(2))
-                                        Else
-                                            Return CParser.ParsingOutcomeTypes.ParseFailed
-                                        End If
-                                    ElseIf inp.Length = 2 Then
-                                        If InStr(1, inp(1), "X") = 1 Then
-                                            direction = CLoadManager.LoadDirections.X
-                                        ElseIf InStr(1, inp(1), "Y") = 1 Then
-                                            direction = CLoadManager.LoadDirections.Y
-                                        ElseIf InStr(1, inp(1), "Z") = 1 Then
-                                            direction = CLoadManager.LoadDirections.Z
-                                        ElseIf IsNumeric(inp(1)) Then
-                                            factor = CSng(inp(1))
-                                        Else
-                                            Return CParser.ParsingOutcomeTypes.ParseFailed
-                                        End If
+                                    'get factor
+                                    If IsNumeric(inp(2)) Then
+                                        factor = CSng(inp(2))
+                                    Else
+                                        Return CParser.ParsingOutcomeTypes.ParseFailed
+                                    End If
+                                ElseIf inp.Length = 2 Then
+                                    If InStr(1, inp(1), "X") = 1 Then
+                                        direction = CLoadManager.LoadDirections.X
+                                    ElseIf InStr(1, inp(1), "Y") = 1 Then
+                                        direction = CLoadManager.LoadDirections.Y
+                                    ElseIf InStr(1, inp(1), "Z") = 1 Then
+                                        direction = CLoadManager.LoadDirections.Z
+                                    ElseIf IsNumeric(inp(1)) Then
+                                        factor = CSng(inp(1))
+                                    Else
+                                        Return CParser.ParsingOutcomeTypes.ParseFailed
                                     End If
                                 End If
                                 'create SELFWEIGHT load
@@ -747,7 +747,7 @@ Public Class CLoadManager
                 cb_type = CLoadCombination.LoadCombOptions.SRSS
                 idx_1 = 3
             ElseIf InStr(1, inp(2), "ABS") > 0 Then
-                cb_type = CLoadCombination.LoadCombOptions.SRSS
+                cb_type = CLoadCombination.LoadCombOptions.ABS
                 idx_1 = 3
             Else
                 cb_type = CLoadCombination.LoadCombOptions.Normal

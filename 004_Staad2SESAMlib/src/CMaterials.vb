@@ -374,7 +374,7 @@ Public Class CMaterials
 
                                         End Select
 
-                                    ElseIf InStr(1, tokens(0), "CDA") = 1 Then
+                                    ElseIf InStr(1, tokens(0), "DAM") = 1 OrElse InStr(1, tokens(0), "CDA") = 1 Then
                                         .CDamp = tokens(1)
 
                                     ElseIf InStr(1, tokens(0), "TYP") = 1 Then
@@ -632,9 +632,9 @@ Public Class CMaterialIsotropic
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
 
-        Dim material_ISO As CMaterialIsotropic = DirectCast(obj, CMaterialIsotropic)
+        Dim material_ISO As CMaterialIsotropic = TryCast(obj, CMaterialIsotropic)
 
-        If material_ISO.E <> Me.E OrElse material_ISO.G <> Me.G OrElse material_ISO.Poisson <> Me.Poisson OrElse _
+        If material_ISO Is Nothing OrElse material_ISO.E <> Me.E OrElse material_ISO.G <> Me.G OrElse material_ISO.Poisson <> Me.Poisson OrElse _
             material_ISO.Density <> Me.Density OrElse material_ISO.Alpha <> Me.Alpha OrElse material_ISO.CDamp <> Me.CDamp Then
             Return False
         Else
@@ -886,7 +886,8 @@ Public Class CMaterialOrthotropic
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
 
-        Dim material_2DO As CMaterialOrthotropic = DirectCast(obj, CMaterialOrthotropic)
+        Dim material_2DO As CMaterialOrthotropic = TryCast(obj, CMaterialOrthotropic)
+        If material_2DO Is Nothing Then Return False
 
         With material_2DO
 

@@ -637,6 +637,8 @@ Public Class CModel
 		If m_coordinates.Count > 0 AndAlso m_elements.Count > 0 Then
 			Dim sw As New System.IO.StreamWriter(fileName)
 			Try
+				' As in WriteGenieFile, numbers are written in the invariant culture.
+				SaveUserCulture()
 				sw.WriteLine("[Format1]")
 				sw.WriteLine("[Coordinates:" & m_coordinates.Count.ToString & "]")
 				' The keys are Integer. The String loop variable converts them implicitly, and
@@ -672,13 +674,13 @@ Public Class CModel
 								For ii As Integer = 0 To .Incidences.Count - 2
 									kk += 1
 									lines.Add(New LineData("L" & kk.ToString, m_coordinates(.Incidences(ii)).InternalIndex.ToString, m_coordinates(.Incidences(ii + 1)).InternalIndex.ToString, 1))
-									surf.Segments.Add(New SegmentData("L" & Format(kk, "00000"), m_coordinates(.Incidences(ii)).InternalIndex, 1))
+									surf.Segments.Add(New SegmentData("L" & kk.ToString, m_coordinates(.Incidences(ii)).InternalIndex, 1))
 								Next
 
 								'Close the polygon (last corner back to first corner):
 								kk += 1
 								lines.Add(New LineData("L" & kk.ToString, m_coordinates(.Incidences(.Incidences.Count - 1)).InternalIndex.ToString, m_coordinates(.Incidences(0)).InternalIndex.ToString, 1))
-								surf.Segments.Add(New SegmentData("L" & Format(kk, "00000"), m_coordinates(.Incidences(.Incidences.Count - 1)).InternalIndex, 1))
+								surf.Segments.Add(New SegmentData("L" & kk.ToString, m_coordinates(.Incidences(.Incidences.Count - 1)).InternalIndex, 1))
 						End Select
 					End With
 				Next
@@ -710,10 +712,10 @@ Public Class CModel
 									Case CGroup.EntityTypes.Member
 										' A group item whose element index is not in
 										' m_elements raises KeyNotFoundException, which the
-										' Catch below swallows.
+										' Catch below hands on to the caller.
 										sw.WriteLine("L" & m_elements(itm.Index).InternalIndex.ToString & ",2")
 									Case CGroup.EntityTypes.Shell
-										sw.WriteLine("S" & m_elements(itm.Index).InternalIndex.ToString & ",4")
+										sw.WriteLine("S" & m_elements(itm.Index).ExternalIndex.ToString & ",4")
 								End Select
 							Next
 						End With
@@ -722,10 +724,12 @@ Public Class CModel
 
 				sw.WriteLine("[eof]")
 			Catch ex As Exception
+				Throw
 			Finally
-				' Any exception above is swallowed. The writer is still closed, so the file
-				' can be left without the [eof] record.
+				' Any exception above reaches the caller. The writer is still closed, so the
+				' file can be left without the [eof] record.
 				sw.Close()
+				RestoreUserCulture()
 			End Try
 		End If
 	End Sub

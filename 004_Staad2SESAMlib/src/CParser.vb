@@ -116,8 +116,8 @@ Partial Public Class CParser
 			Dim rec As String = CUtilities.CondenseWhiteSpace(records.GetRecord.Trim(), 1)
 			m_parent.CurInputLineLast += 1
 
-			'single line continuation record?
-			If (m_parent.ParseUtilities.HasContinuationToken(rec) <> Nothing) Then
+			'single line continuation record? A comment is never continued.
+			If (Not m_parent.ParseUtilities.IsCommentOrBlankRecord(rec)) AndAlso (m_parent.ParseUtilities.HasContinuationToken(rec) <> Nothing) Then
 
 				Me.m_blockRecords.Add(Me.GetContinuationLines(records, rec))
 
@@ -549,9 +549,12 @@ Partial Public Class CParser
 									Dim vecSpan As New Vector3D(pNod0, pNod1, False)
 									Dim spanLength As Single = vecSpan.Length
 									vecSpan.Normalize()
-									' Every node other than the two end nodes is tested
-									' against the segment between them, with tolerance 0.001.
-									' Both end indexes must be present in Coordinates.
+									' The two end nodes belong to the list. Every other node
+									' is tested against the segment between them, with
+									' tolerance 0.001. Both end indexes must be present in
+									' Coordinates.
+									If (Not retList.Contains(iFrom)) Then retList.Add(iFrom)
+									If (Not retList.Contains(iTo)) Then retList.Add(iTo)
 									For Each nod As CNode In m_model.Coordinates.Values
 										If (nod.ExternalIndex <> iFrom AndAlso nod.ExternalIndex <> iTo) Then
 											If (CLinAlg3D.PointWithinSegment(nod.Coord, pNod0, pNod1, spanLength, 0.001F)) Then
@@ -559,6 +562,8 @@ Partial Public Class CParser
 											End If	'Coord within span
 										End If	'not defining points
 									Next	'nod
+									' GEN is part of the interval
+									atom += 1
 
 
 								Else

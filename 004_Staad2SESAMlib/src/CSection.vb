@@ -128,8 +128,8 @@ Public Class CSectionWideFlange : Inherits CSectionBaseClass
     End Sub
 
     ''' <summary>
-    ''' The command takes only D, WF, TW and TF. Single.ToString follows the current culture, so the
-    ''' decimal separator in the command depends on the machine settings.
+    ''' The command takes only D, WF, TW and TF. Single.ToString follows the current culture, which
+    ''' WriteGenieFile sets to the invariant one while it writes.
     ''' </summary>
     Public Overrides Function GenieSyntax() As String
         Dim sb As New Text.StringBuilder

@@ -136,8 +136,8 @@ Public Class CSectionGeneral
     Public Overrides Function GenieSyntax() As String
         Dim bld As New System.Text.StringBuilder()
         bld.Append("GeneralSection(")
-        ' Single.ToString follows the current culture, so the decimal separator in the output
-        ' depends on it.
+        ' Single.ToString follows the current culture, which WriteGenieFile sets to the invariant
+        ' one while it writes.
         bld.Append(Me.AX.ToString)
         bld.Append(", ")
         bld.Append(Me.IX.ToString)

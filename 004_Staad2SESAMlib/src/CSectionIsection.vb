@@ -89,7 +89,6 @@ Public Class CSectionIsection
         bld.Append(Me.TWW.ToString)
         bld.Append(", ")
         bld.Append(tf.ToString)
-        bld.Append(", ")
         bld.Append(")")
 
         Return bld.ToString

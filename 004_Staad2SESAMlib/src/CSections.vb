@@ -198,7 +198,7 @@ Public Class CSections
                         sectionName = "UP" & sectionName
                     End If
                     '
-                    If m_upTables(tableIndex).ContainsKey(sectionName) Then
+                    If m_upTables.ContainsKey(tableIndex) AndAlso m_upTables(tableIndex).ContainsKey(sectionName) Then
                         Dim sectionTable As CSectionBaseClass
                         '
                         ' obtain the section from the user-provided section table
@@ -227,7 +227,7 @@ Public Class CSections
             Else
                 ' Builds COUNTRY@TABLE@<next word>@<remaining words joined by _>. For example,
                 ' TABLE ST HE300A under a European header gives EUROPEAN@TABLE@ST@HE300A.
-                If (InStr(1, words2(c1), "TABLE", CompareMethod.Binary) = 1) Then
+                If (InStr(1, words2(c1), "TAB", CompareMethod.Binary) = 1) Then
                     '
                     sb.Append("TABLE")
                     sb.Append("@")
@@ -775,10 +775,10 @@ Public Class CSections
                                     '
                                     innerDiameter = m_model.UnitManager.LengthIn(CSng(items(2)))
                                     outerDiameter = m_model.UnitManager.LengthIn(CSng(items(4)))
-                                    wallThickness = (innerDiameter - outerDiameter) / 2.0F
+                                    wallThickness = (outerDiameter - innerDiameter) / 2.0F
                                     '
                                     Return "PipeSection(" & innerDiameter.ToString & ", " & wallThickness.ToString & ")"
-                                ElseIf (items(3).EndsWith("SHS")) Then
+                                ElseIf (items(3).StartsWith("SHS")) Then
                                     ' European SHS profiles are defined by side length, i.e.
                                     ' SHS40X3, SHS219.1X6.3 etc.
                                     Dim innerSide As Single
