@@ -79,6 +79,18 @@ FINISH
         Return model
     End Function
 
+    ''' <summary>Starts a timer that closes every open form but main with result, as a user answers a dialog.</summary>
+    Public Function AnswerDialogs(main As Form, result As DialogResult) As Timer
+        Dim timer As New Timer With {.Interval = 300}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot main).ToList
+                                       f.DialogResult = result
+                                   Next
+                               End Sub
+        timer.Start()
+        Return timer
+    End Function
+
     Private Const FLAGS As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
 
     ''' <summary>Calls the private method name of target.</summary>

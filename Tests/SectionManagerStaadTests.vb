@@ -111,15 +111,9 @@ INSERT INTO [C Shapes] VALUES ('C10X20', 10.0);"
     <Fact>
     Public Sub BrowsingAnotherFolderListsOnlyItsDatabases()
         Dim first As FileInfo = MakeDatabase(), second As FileInfo = MakeDatabase()
-        Dim timer As New Timer With {.Interval = 300}
-        AddHandler timer.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) Not TypeOf o Is frmSectionManager).ToList
-                                       f.DialogResult = DialogResult.OK
-                                   Next
-                               End Sub
         Using form As New frmSectionManager
             form.Show()
-            timer.Start()
+            Dim timer As Timer = AnswerDialogs(form, DialogResult.OK)
             For Each fi As FileInfo In {first, second}
                 ChDir(fi.DirectoryName)
                 CallPrivate(form, "btnDBLocation_Click", form, EventArgs.Empty)

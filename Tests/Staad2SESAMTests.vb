@@ -31,6 +31,19 @@ Public Class Staad2SESAMTests
     End Sub
 
     <Fact>
+    Public Sub ConvertRefusesAToleranceThatIsNoNumber()
+        Dim file As String = WriteModel(FRAME)
+        Using form As New frmMain
+            Member(Of TextBox)(form, "txtGenieTolerance").Text = "abc"
+            Member(Of TextBox)(form, "txtStaadModelFile").Text = file
+            Dim timer As Timer = AnswerDialogs(form, DialogResult.OK)
+            CallPrivate(form, "Convert", form, EventArgs.Empty, True)
+            timer.Stop()
+            Assert.False(IO.File.Exists(Path.ChangeExtension(file, ".lis")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ConvertIsEnabledOnlyForAnExistingFileTypedOrDropped()
         Dim file As String = WriteModel(FRAME)
         Using form As New frmMain

@@ -41,7 +41,7 @@ Public Class frmMain
                 Dim str As String = Enumerable.ElementAt(args, 1)
                 ' Only the second argument is read, and it is compared case-insensitively; any
                 ' further arguments are ignored.
-                If (str.ToUpper().Equals("/EXIT")) Then
+                If (str.ToUpperInvariant().Equals("/EXIT")) Then
                     close_silent_flag = True
                 End If
             End If
@@ -91,8 +91,8 @@ Public Class frmMain
             'If more than one file is dragged/dropped, cannot continue.
             If FileList.Length = 1 Then
                 fileExt = System.IO.Path.GetExtension(FileList(0))
-                ' The comparison is case-sensitive, so a file ending in ".STD" is refused.
-                If fileExt = ".std" Then
+                ' The comparison ignores case, so a file ending in ".STD" is taken too.
+                If String.Equals(fileExt, ".std", StringComparison.OrdinalIgnoreCase) Then
                     e.Effect = DragDropEffects.Copy 'Dragged file is a ".std" file, so copy it
                 Else
                     e.Effect = DragDropEffects.None
@@ -163,14 +163,17 @@ Public Class frmMain
             Dim staadmodel As New CModel
             Dim model_file As New System.IO.FileInfo(txtStaadModelFile.Text)
             ' Create logfile name (in the same folder as the Staad model file)
-            Dim logfilename As String = model_file.DirectoryName & "\" & Replace(model_file.Name, model_file.Extension, "") & ".lis"
+            Dim logfilename As String = model_file.DirectoryName & "\" & Path.GetFileNameWithoutExtension(model_file.Name) & ".lis"
             Dim opt As CParser.ParseOptions
             opt.ParsePMember = chkIncludePMember.Checked
             ' Populate GeniE options
             Dim genie_opt As CModel.GenieOptions
-            ' CType uses the current culture, so a non-numeric tolerance throws
-            ' InvalidCastException here, before the wait cursor is set and before any file is
-            ' written.
+            ' CType uses the current culture. A non-numeric tolerance is refused here, before the
+            ' wait cursor is set and before any file is written.
+            If Not IsNumeric(txtGenieTolerance.Text) Then
+                MsgBox("Tolerance " & txtGenieTolerance.Text & " is not a number!", MsgBoxStyle.Exclamation)
+                Exit Sub
+            End If
             genie_opt.PointTolerance = CType(txtGenieTolerance.Text, Single)
             genie_opt.UseTolerantModeling = chkUseTolerantModelling.Checked
             genie_opt.RotateZUp = chkRotateZUp.Checked
@@ -179,41 +182,46 @@ Public Class frmMain
             ' set wait cursor, since processing may be lengthy
             Cursor = Cursors.WaitCursor
 
-            If (staadmodel.Parse(model_file.FullName, logfilename, opt) = True) Then
+            Try
+                If (staadmodel.Parse(model_file.FullName, logfilename, opt) = True) Then
 
-                ' rebuild and print summary for all the model elements
-                staadmodel.PrintSummary(rtModelSummary, chkIncludeSummaryDetails.Checked)
-                ' Collect 2D elements
-                m_2D_elements = staadmodel.GetBeamElements
-                rtModelSummary.AppendText(vbCrLf)
-                rtModelSummary.AppendText("There are " & m_2D_elements.Count.ToString & " 2D elements in the model.")
-                ' Write Genie source file (.js)
+                    ' rebuild and print summary for all the model elements
+                    staadmodel.PrintSummary(rtModelSummary, chkIncludeSummaryDetails.Checked)
+                    ' Collect 2D elements
+                    m_2D_elements = staadmodel.GetBeamElements
+                    rtModelSummary.AppendText(vbCrLf)
+                    rtModelSummary.AppendText("There are " & m_2D_elements.Count.ToString & " 2D elements in the model.")
+                    ' Write Genie source file (.js)
 
-                staadmodel.WriteGenieFile(model_file.DirectoryName & "\" & Replace(model_file.Name, model_file.Extension, "") & ".js", opt, genie_opt)
+                    staadmodel.WriteGenieFile(model_file.DirectoryName & "\" & Path.GetFileNameWithoutExtension(model_file.Name) & ".js", opt, genie_opt)
 
 
-                ' Show logfile contents
-                If Not force_exit Then Shell("Notepad " & logfilename, AppWinStyle.NormalFocus, False)
-                ' Sections is enabled only here, because m_2D_elements is filled only after a
-                ' successful parse.
-                btnSections.Enabled = True
-                ' restore cursor
+                    ' Show logfile contents
+                    If Not force_exit Then Shell("Notepad " & logfilename, AppWinStyle.NormalFocus, False)
+                    ' Sections is enabled only here, because m_2D_elements is filled only after a
+                    ' successful parse.
+                    btnSections.Enabled = True
+                    ' restore cursor
+                    Cursor = Cursors.Default
+                    Exit Sub
+
+                Else
+                    ' restore cursor
+                    Cursor = Cursors.Default
+                    ' Show model file contents
+                    If Not force_exit Then Shell("Notepad " & txtStaadModelFile.Text, AppWinStyle.NormalFocus, False)
+                    ' Show message
+                    MsgBox("Parsing failed in line " & (staadmodel.Parser.InputLinesProcessed + 1).ToString, MsgBoxStyle.Exclamation)
+                    ' The .js script is written in both branches, so a failed parse still produces
+                    ' one.
+                    staadmodel.WriteGenieFile(model_file.DirectoryName & "\" & Path.GetFileNameWithoutExtension(model_file.Name) & ".js", opt, genie_opt)
+
+
+                End If
+            Finally
+                ' The cursor is restored also when the conversion throws.
                 Cursor = Cursors.Default
-                Exit Sub
-
-            Else
-                ' restore cursor
-                Cursor = Cursors.Default
-                ' Show model file contents
-                If Not force_exit Then Shell("Notepad " & txtStaadModelFile.Text, AppWinStyle.NormalFocus, False)
-                ' Show message
-                MsgBox("Parsing failed in line " & (staadmodel.Parser.InputLinesProcessed + 1).ToString, MsgBoxStyle.Exclamation)
-                ' The .js script is written in both branches, so a failed parse still produces
-                ' one.
-                staadmodel.WriteGenieFile(model_file.DirectoryName & "\" & Replace(model_file.Name, model_file.Extension, "") & ".js", opt, genie_opt)
-
-
-            End If
+            End Try
 
         Else
             MsgBox("File " & txtStaadModelFile.Text & " not found!", MsgBoxStyle.Exclamation)
