@@ -95,15 +95,9 @@ Public Class TelreTiaTests
 
     <Fact>
     Public Sub DialogsGiveEmptyOnCancel()
-        Dim timer As New Timer With {.Interval = 300}
-        AddHandler timer.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-                                       f.DialogResult = DialogResult.Cancel
-                                   Next
-                               End Sub
         ' A folder of its own: Mono's file dialog can hang when it is cancelled while it still lists a big folder.
         Dim folder As String = Path.GetDirectoryName(WriteModel(""))
-        timer.Start()
+        Dim timer As Timer = AnswerDialogs(Nothing, DialogResult.Cancel)
         Assert.Equal("", CUtilities.GetInputFile(folder, "Pick"))
         Assert.Null(CUtilities.GetInputFiles(folder, "Pick"))
         Assert.Equal("", CUtilities.GetOutputFile(folder, "Save"))

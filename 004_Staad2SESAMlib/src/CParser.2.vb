@@ -590,7 +590,7 @@ Partial Public Class CParser
 
 		ElseIf (InStr(1, atoms(0), "SET") = 1) AndAlso (InStr(1, atoms(1), "Z") = 1) Then
 			' Only SET Z UP is handled here; other SET records go to the next branch.
-			If (InStr(1, atoms(1), "Z") = 1) AndAlso (InStr(1, atoms(2), "UP") = 1) Then
+			If (InStr(1, atoms(2), "UP") = 1) Then
 				m_model.ZUp = True
 				Return ParsingOutcomeTypes.ParseOK
 
