@@ -23,7 +23,7 @@ Public Class TelreTiaTests
 
     <Fact>
     Public Sub FilletRunsAlongTheArcFromFirstToSecondCut()
-        Dim status As CLinAlg3D.FilleStatusCodes
+        Dim status As CLinAlg3D.FilletStatusCodes
         Dim origin As New Point3D(0, 0, 0)
         Dim pts As List(Of Point3D) = CLinAlg3D.CalculateFilletPoints(origin, New Point3D(10, 0, 0), origin, New Point3D(0, 10, 0), 2, status)
         Assert.Equal(10, pts.Count)
@@ -35,7 +35,7 @@ Public Class TelreTiaTests
             Assert.Equal(chord, CLinAlg3D.DistancePointPoint(pts(i - 1), pts(i)), 3)
         Next
         Assert.Null(CLinAlg3D.CalculateFilletPoints(origin, New Point3D(1, 0, 0), New Point3D(0, 1, 0), New Point3D(1, 1, 0), 2, status))
-        Assert.Equal(CLinAlg3D.FilleStatusCodes.LinesAreParallel, status)
+        Assert.Equal(CLinAlg3D.FilletStatusCodes.LinesAreParallel, status)
     End Sub
 
     <Fact>

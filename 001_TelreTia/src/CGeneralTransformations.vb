@@ -61,7 +61,7 @@ Public Class CGeneralTransformations
 		m_t = t
 	End Sub
 
-	Public Function PointMagic(ByVal p As Point3D, ByVal direction As TransformDirections) As Point3D
+	Public Function TransformPoint(ByVal p As Point3D, ByVal direction As TransformDirections) As Point3D
 		Dim v() As Double = {p.x, p.y, p.z}
 		Dim res(2) As Double
 		For i As Integer = 0 To 2

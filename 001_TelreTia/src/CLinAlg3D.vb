@@ -231,12 +231,12 @@ Public Structure Vector3D
   ''' A zero vector is left unchanged rather than divided by zero.
   ''' </summary>
   Public Sub Normalize()
-    Dim tolerance As Single = x * x + y * y + z * z
-    If tolerance > 0.0F Then
-      tolerance = CSng(Sqrt(tolerance))
-      x /= tolerance
-      y /= tolerance
-      z /= tolerance
+    Dim length As Single = x * x + y * y + z * z
+    If length > 0.0F Then
+      length = CSng(Sqrt(length))
+      x /= length
+      y /= length
+      z /= length
     End If
   End Sub
   Public Sub Scale(ByVal scalar As Single)
@@ -306,7 +306,7 @@ Public Class CLinAlg3D
 
   Private Const m_PI_HALF As Double = PI / 2
 
-  Public Enum FilleStatusCodes
+  Public Enum FilletStatusCodes
     LinesAreParallel = 1
     LinesDoNotIntersect = 3
     Singularity = 4
@@ -329,7 +329,7 @@ Public Class CLinAlg3D
   ''' <returns>List of Point3D points approximating the circular arc.</returns>
   Public Shared Function CalculateFilletPoints(ByVal p1 As Point3D, ByVal p2 As Point3D, _
           ByVal p3 As Point3D, ByVal p4 As Point3D, ByVal radius As Single, _
-          ByRef status As FilleStatusCodes, _
+          ByRef status As FilletStatusCodes, _
           Optional ByVal spacing As Single = 10.0F, Optional ByVal eps As Single = 0.001F) As List(Of Point3D)
 
     ' The lines are p1→p2 and p3→p4, and their directions are normalised before any angle test.
@@ -349,7 +349,7 @@ Public Class CLinAlg3D
     ' die Bedingung muss unbedingt überprüft werden, zu
     ' Beginn der Prozedur:
     If CLinAlg3D.VectorsAreParallel(v1, v2) Then
-      status = FilleStatusCodes.LinesAreParallel
+      status = FilletStatusCodes.LinesAreParallel
       Return Nothing
     End If
 
@@ -359,19 +359,19 @@ Public Class CLinAlg3D
     ' gezeichnet werden:
     Dim distance As Single = CLinAlg3D.DistanceLineLine(p1, p2, p3, p4)
     If distance > eps Then
-      status = FilleStatusCodes.LinesDoNotIntersect
+      status = FilletStatusCodes.LinesDoNotIntersect
       Return Nothing
     End If
 
     Dim lPoint As Point3D
     lPoint = IntersectionLineLine(p1, p2, p3, p4, status)
 
-    If status = FilleStatusCodes.LinesAreParallel Then
-      status = FilleStatusCodes.Singularity
+    If status = FilletStatusCodes.LinesAreParallel Then
+      status = FilletStatusCodes.Singularity
       Return Nothing
     End If
     If status = 2 Then
-      status = FilleStatusCodes.GeneralError
+      status = FilletStatusCodes.GeneralError
       Return Nothing
     End If
 
@@ -383,7 +383,7 @@ Public Class CLinAlg3D
     Dim vRot As Vector3D = Vector3D.Cross(v1, v2)
     vRot.Normalize()
 
-    Dim mVp As New Vector3D(v1 + v2)
+    Dim mVp As Vector3D = v1 + v2
     mVp.Normalize()
     ' The centre is moved away from the intersection along the normalised v1+v2 by
     ' radius/sin(kappa/2). For example, with perpendicular directions and radius 10, the offset is
@@ -406,15 +406,15 @@ Public Class CLinAlg3D
     ' CInt rounds half to even, and spacing is then recomputed so the steps divide the sweep
     ' evenly. For example, a sweep of 85° with spacing 10 gives CInt(8.5) = 8 steps of 10.625°.
     Dim nPoints As Integer = CInt(angleKappa / spacing)
-    spacing = CSng(angleKappa / nPoints)
+    spacing = angleKappa / nPoints
     Dim transfo As New CGeneralTransformations(False)
 
-    transfo.AddRotationAboutAxis(mp, mp.OffsetBy(vRot), (-spacing), True, True)
+    transfo.AddRotationAboutAxis(mp, mp.OffsetBy(vRot), -spacing, True, True)
     Dim pList As New List(Of Point3D)
     pList.Add(ptCutV1)
     Dim previous As Point3D = ptCutV1
     For index As Integer = 1 To nPoints - 1
-      previous = transfo.PointMagic(previous, CGeneralTransformations.TransformDirections.Forward)
+      previous = transfo.TransformPoint(previous, CGeneralTransformations.TransformDirections.Forward)
       pList.Add(previous)
     Next
     pList.Add(ptCutV2)
@@ -444,7 +444,7 @@ Public Class CLinAlg3D
     Try
       Dim mat(2, 2) As Single
       Dim inv(2, 2) As Single
-      Dim parallels As Boolean
+      Dim inverted As Boolean
       Dim v1 As Single
       Dim v2 As Single
 
@@ -476,27 +476,27 @@ Public Class CLinAlg3D
       v1 = vecV1.x * (p3.x - p1.x) + vecV1.y * (p3.y - p1.y) + vecV1.z * (p3.z - p1.z)
       v2 = -(vecV2.x * (p3.x - p1.x) + vecV2.y * (p3.y - p1.y) + vecV2.z * (p3.z - p1.z))
 
-      InvertMatrix(mat, inv, parallels)
+      InvertMatrix(mat, inv, inverted)
 
-      Status = CInt(Not parallels)
+      Status = CInt(Not inverted)
 
       If Status = 0 Then
-        Dim tmpV As Single = inv(1, 1) * v1 + inv(1, 2) * v2
+        Dim distanceFromP1 As Single = inv(1, 1) * v1 + inv(1, 2) * v2
 
-        Dim candidateA As Point3D = p1.OffsetBy(vecV1.Scaled(tmpV))
+        Dim intersection As Point3D = p1.OffsetBy(vecV1.Scaled(distanceFromP1))
         If boolReturnParameters Then
           If l1 > 0.0F Then
-            t1 = CSng(tmpV / l1)
+            t1 = distanceFromP1 / l1
           Else
-            t1 = tmpV
+            t1 = distanceFromP1
           End If
           If l2 > 0.0F Then
-            t2 = CSng((inv(2, 1) * v1 + inv(2, 2) * v2) / l2)
+            t2 = (inv(2, 1) * v1 + inv(2, 2) * v2) / l2
           Else
             t2 = inv(2, 1) * v1 + inv(2, 2) * v2
           End If
         End If
-        Return candidateA
+        Return intersection
 
       Else
         Status = 1
@@ -554,7 +554,7 @@ Public Class CLinAlg3D
     ' Der Abstand der beiden Geraden ist dann
     ' d = (u*v × w)/(|vxw|) ::=Einheitsvektor und Länge der Geraden
     Dim u As New Vector3D(p1, p3)
-    Dim vCrossW As New Vector3D(Vector3D.Cross(v, w))
+    Dim vCrossW As Vector3D = Vector3D.Cross(v, w)
     Dim distance As Single = Math.Abs(u.Dot(vCrossW))
 
 
@@ -658,16 +658,16 @@ Public Class CLinAlg3D
   ''' <returns>Angle between two vectors</returns>
   Public Shared Function VectorAngle(ByVal v1Unit As Vector3D, _
           ByVal v2Unit As Vector3D) As Single
-    ' The result is in radians, from 0 to PI. The formula only holds for unit vectors, because lun
-    ' is used as the cosine directly.
-    Dim lun As Single = Vector3D.Dot(v1Unit, v2Unit)
-    If Math.Abs(Math.Abs(lun) - 1.0F) > 0.000001F Then
-      ' Atan(-x/Sqrt(1-x²)) + PI/2 equals Acos(x). For example, lun = 0.5 gives -0.5236 + 1.5708 =
-      ' 1.0472 rad (60°). The else branch keeps the Sqrt away from zero when |lun| is within 1e-6
+    ' The result is in radians, from 0 to PI. The formula only holds for unit vectors, because the
+    ' dot product is used as the cosine directly.
+    Dim cosine As Single = Vector3D.Dot(v1Unit, v2Unit)
+    If Math.Abs(Math.Abs(cosine) - 1.0F) > 0.000001F Then
+      ' Atan(-x/Sqrt(1-x²)) + PI/2 equals Acos(x). For example, cosine = 0.5 gives -0.5236 + 1.5708 =
+      ' 1.0472 rad (60°). The else branch keeps the Sqrt away from zero when |cosine| is within 1e-6
       ' of 1: a dot product near +1 is an angle of 0, one near -1 an angle of PI.
-      Return CSng(Atan(-lun / Sqrt(-lun * lun + 1)) + m_PI_HALF)
+      Return CSng(Atan(-cosine / Sqrt(-cosine * cosine + 1)) + m_PI_HALF)
     Else
-      If lun > 0 Then
+      If cosine > 0 Then
         Return 0
       Else
         Return CSng(PI)
@@ -693,12 +693,12 @@ Public Class CLinAlg3D
           ByVal v2 As Vector3D) As Single
     ' Both inputs must be unit vectors. A dot product that drifts past ±1 makes Acos return NaN.
     ' For example, a dot of -0.5 gives 120°, which is folded to 60°.
-    Dim lun As Single = Vector3D.Dot(v1, v2)
+    Dim angle As Single = Vector3D.Dot(v1, v2)
 
-    lun = CSng(Acos(lun))
-    If lun > m_PI_HALF Then lun = CSng(PI - lun)
+    angle = CSng(Acos(angle))
+    If angle > m_PI_HALF Then angle = CSng(PI - angle)
     ' acute angle, always smaller PI/2 (smaller than 90°)
-    Return lun
+    Return angle
   End Function
 
   ''' <summary>
@@ -717,11 +717,11 @@ Public Class CLinAlg3D
                                               Optional ByVal tol As Single = 0.001F) As Boolean
     ' VectorAngle expects unit vectors, so non-unit input gives a wrong angle here. tol is in
     ' radians, and 0.001 is about 0.057°.
-    Dim parallel As Single = VectorAngle(v1, v2)
+    Dim angle As Single = VectorAngle(v1, v2)
     If boolAllowOppositeDirections Then
-      Return (Math.Abs(parallel) < tol) Or (Math.Abs(Math.Abs(parallel - PI)) < tol)
+      Return (Math.Abs(angle) < tol) Or (Math.Abs(Math.Abs(angle - PI)) < tol)
     Else
-      Return (Math.Abs(parallel) < tol)
+      Return (Math.Abs(angle) < tol)
     End If
   End Function
 
@@ -889,23 +889,23 @@ Public Class CPicToBitmap
   ''' </summary>
   Public Function copyRect(ByVal src As PictureBox, ByVal rect As Rectangle) As Bitmap
     Dim g1, g2 As Graphics
-    Dim B, C As IntPtr
+    Dim hdcSource, hdcDest As IntPtr
     Dim Bmp As Bitmap
 
     g1 = src.CreateGraphics()
     Bmp = New Bitmap(src.Width, src.Height, g1)
     g2 = Graphics.FromImage(Bmp)
-    B = g1.GetHdc
-    C = g2.GetHdc
+    hdcSource = g1.GetHdc
+    hdcDest = g2.GetHdc
 
     ' &HCC0020 is the GDI raster operation SRCCOPY, a plain source copy.
-    BitBlt(C, 0, 0, rect.Width, rect.Height, B, rect.X, rect.Y, &HCC0020)
+    BitBlt(hdcDest, 0, 0, rect.Width, rect.Height, hdcSource, rect.X, rect.Y, &HCC0020)
     ' The clone is taken while both device contexts are still held, before they are released
     ' below.
     copyRect = CType(Bmp.Clone(), Bitmap)
 
-    g1.ReleaseHdc(B)
-    g2.ReleaseHdc(C)
+    g1.ReleaseHdc(hdcSource)
+    g2.ReleaseHdc(hdcDest)
     g1.Dispose()
     g2.Dispose()
     Bmp.Dispose()

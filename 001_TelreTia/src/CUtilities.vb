@@ -17,8 +17,7 @@ Public Class CUtilities
 	
 	Public Shared Function AppVersionStamp() As String
 		Dim sb As New System.Text.StringBuilder
-		Dim nfo As Microsoft.VisualBasic.ApplicationServices.AssemblyInfo = My.Application.Info
-		With nfo
+		With My.Application.Info
 			sb.Append(.ProductName)
 			sb.Append(" ")
 			sb.Append(.Version.Major)
@@ -195,8 +194,8 @@ Public Class CUtilities
 
 	Public Shared Function CondenseWhiteSpace(ByVal sInString As String, Optional ByVal NBlanks As Integer = 1) As String
 		'finds contiguous strings of blanks, reduces to NBlanks
-		Dim sOneBlank As String = New String(" "c, CInt(NBlanks))
-		Dim sNBlanks As String = New String(" "c, CInt(NBlanks) + 1)
+		Dim sOneBlank As String = New String(" "c, NBlanks)
+		Dim sNBlanks As String = New String(" "c, NBlanks + 1)
 		' Replace makes one non-overlapping pass, so three blanks reduced to one need two passes:
 		' "   " becomes "  ", then " ".
 		Do
