@@ -424,19 +424,19 @@ Public Class CCommandProcessor
                     ' it.
                     Dim intMembers As List(Of Integer) = m_parseUtil.ExpandInputList(strAtoms, CGroup.EntityTypes.Member, New List(Of String)({"J1", "J2", "J3", "J4"}), intAtom, True)
 
-                    Dim er As CShell.CornerRelaseIndexes
+                    Dim er As CShell.CornerReleaseIndexes
                     If InStr(1, strAtoms(intAtom), "J1") = 1 Then
                         ' Release at J1
-                        er = CShell.CornerRelaseIndexes.AtJ1
+                        er = CShell.CornerReleaseIndexes.AtJ1
                     ElseIf InStr(1, strAtoms(intAtom), "J2") = 1 Then
                         ' Release at J2
-                        er = CShell.CornerRelaseIndexes.AtJ2
+                        er = CShell.CornerReleaseIndexes.AtJ2
                     ElseIf InStr(1, strAtoms(intAtom), "J3") = 1 Then
                         ' Release at J3
-                        er = CShell.CornerRelaseIndexes.AtJ3
+                        er = CShell.CornerReleaseIndexes.AtJ3
                     ElseIf InStr(1, strAtoms(intAtom), "J4") = 1 Then
                         ' Release at J4
-                        er = CShell.CornerRelaseIndexes.AtJ4
+                        er = CShell.CornerReleaseIndexes.AtJ4
                     End If
 
                     ' Process release options
@@ -467,7 +467,7 @@ Public Class CCommandProcessor
                     Next
 
                     ' Create CElementReleaseData object
-                    Dim rsdt As New CShell.CElementReleaseData(sRF, er)
+                    Dim releaseData As New CShell.CElementReleaseData(sRF, er)
 
                     ' Assign to shell(s)
                     For Each intID As Integer In intMembers
@@ -476,7 +476,7 @@ Public Class CCommandProcessor
                             ' earlier.
                             Case (CElement.ElementTypes.Shell4)
                                 Dim shl As CShell = DirectCast(m_model.Elements(intID), CShell)
-                                shl.ReleaseData = rsdt
+                                shl.ReleaseData = releaseData
                         End Select
                     Next
 
@@ -521,7 +521,7 @@ Public Class CCommandProcessor
 
                     Dim etType As CGroup.EntityTypes
                     If InStr(1, strAtoms(2), "MEM") = 1 Then
-                        etType = CType(12, CGroup.EntityTypes)
+                        etType = CGroup.EntityTypes.Member Or CGroup.EntityTypes.Shell
                     Else
                         etType = CGroup.EntityTypes.None
                     End If
@@ -630,7 +630,7 @@ Public Class CCommandProcessor
 
                     ' Member only when atom 2 starts with MEM. Otherwise AssignFlexiProperty picks
                     ' the target from the ALL, BEA, PLA or SOL keyword in atom 2.
-                    Dim egTarget As CGroup.EntityTypes = CInt(IIf(InStr(1, strAtoms(2), "MEM") = 1, CGroup.EntityTypes.Member, CGroup.EntityTypes.None))
+                    Dim egTarget As CGroup.EntityTypes = If(InStr(1, strAtoms(2), "MEM") = 1, CGroup.EntityTypes.Member, CGroup.EntityTypes.None)
                     AssignFlexiProperty(t, sCalcValue, egTarget, strAtoms, boolReadPastEOB)
 
                 ElseIf InStr(1, strAtoms(0), "BET") = 1 Then
@@ -711,17 +711,17 @@ Public Class CCommandProcessor
     ''' error.
     ''' </summary>
     Private Sub AssignFlexiProperty(ByVal flexiPropertyItem As CElement.FlexiPropertyItems, ByVal value As Single, _
-                                    ByVal qualilifier As CGroup.EntityTypes, ByVal atoms() As String, ByRef boolReadPastEOB As Boolean)
+                                    ByVal qualifier As CGroup.EntityTypes, ByVal atoms() As String, ByRef boolReadPastEOB As Boolean)
         ' Assign FlexiProperty Value to elements in list or all elements 
         ' Determine which part of the atom array contains the targets: one list of srings (just for SESAM) followed by
         ' a set of lists of strings (for Staad)
-        If qualilifier = CGroup.EntityTypes.Member Then
+        If qualifier = CGroup.EntityTypes.Member Then
             ' First two and final two are for STAAD - may be multiple lists of items
             Dim intEnd As Integer = atoms.Length - 4
             ' Same slice as for MATERIAL: "DENSITY 7.8 MEMBER 1 TO 5" gives v = {"1","TO","5"}.
             Dim v(intEnd) As String
             Array.Copy(atoms, 3, v, 0, intEnd + 1)
-            For Each intID As Integer In m_parseUtil.ExpandInputList(v, qualilifier, Nothing, -1, True)
+            For Each intID As Integer In m_parseUtil.ExpandInputList(v, qualifier, Nothing, -1, True)
                 ' Assign value
                 m_model.Elements(intID).FlexiProperty(flexiPropertyItem) = value
             Next
@@ -763,7 +763,6 @@ Public Class CCommandProcessor
     Public Function ProcessSupports(ByVal records As CFileRecords, ByRef boolReadPastEOB As Boolean) As CParser.ParsingOutcomeTypes
         ' Process SUPPORTS command
         Dim etTarget As CGroup.EntityTypes = CGroup.EntityTypes.Joint
-        Dim strMaterial As String = vbNullString
 
         Try
             Do While Not records.IsEOF
@@ -779,13 +778,13 @@ Public Class CCommandProcessor
                     Dim intTargets As List(Of Integer) = m_parseUtil.ExpandInputList(strAtoms, etTarget, New List(Of String)({"PINNED", "FIXED", "ENF"}), atom, True)
 
                     ' Check what release
-                    Dim iEqui As CModel.DOFCodes = CModel.DOFCodes.All
+                    Dim boundary As CModel.DOFCodes = CModel.DOFCodes.All
                     ' Unlike the keyword search above, the support keyword must match exactly in
                     ' full.
                     If strAtoms(atom) = "PINNED" Then
-                        iEqui = CModel.DOFCodes.Pinned
+                        boundary = CModel.DOFCodes.Pinned
                     ElseIf strAtoms(atom) = "FIXED" Then
-                        iEqui = CModel.DOFCodes.All
+                        boundary = CModel.DOFCodes.All
                         If strAtoms.Length > atom + 1 Then
                             ' BUT specified
                             If InStr(1, strAtoms(atom + 1), "BUT") = 1 Then
@@ -794,40 +793,40 @@ Public Class CCommandProcessor
                                 ' exactly, and unknown names are skipped silently.
                                 For i As Integer = atom + 2 To strAtoms.Length - 1
                                     If strAtoms(i) = "FX" Then
-                                        iEqui = iEqui Xor CModel.DOFCodes.DofFX
+                                        boundary = boundary Xor CModel.DOFCodes.DofFX
                                     ElseIf strAtoms(i) = "FY" Then
-                                        iEqui = iEqui Xor CModel.DOFCodes.DofFY
+                                        boundary = boundary Xor CModel.DOFCodes.DofFY
                                     ElseIf strAtoms(i) = "FZ" Then
-                                        iEqui = iEqui Xor CModel.DOFCodes.DofFZ
+                                        boundary = boundary Xor CModel.DOFCodes.DofFZ
                                     ElseIf strAtoms(i) = "MX" Then
-                                        iEqui = iEqui Xor CModel.DOFCodes.DofMX
+                                        boundary = boundary Xor CModel.DOFCodes.DofMX
                                     ElseIf strAtoms(i) = "MY" Then
-                                        iEqui = iEqui Xor CModel.DOFCodes.DofMY
+                                        boundary = boundary Xor CModel.DOFCodes.DofMY
                                     ElseIf strAtoms(i) = "MZ" Then
-                                        iEqui = iEqui Xor CModel.DOFCodes.DofMZ
+                                        boundary = boundary Xor CModel.DOFCodes.DofMZ
                                     End If
 
                                 Next
                             End If
                         End If
                     ElseIf strAtoms(atom) = "ENFORCED" Then
-                        iEqui = CModel.DOFCodes.EnforcedAll
+                        boundary = CModel.DOFCodes.EnforcedAll
                         If strAtoms.Length > atom + 1 Then
                             ' BUT specified
                             If InStr(1, strAtoms(atom + 1), "BUT") = 1 Then
                                 For i As Integer = atom + 2 To strAtoms.Length - 1
                                     If strAtoms(i) = "FX" Then
-                                        iEqui = iEqui Xor CModel.DOFCodes.EnforcedFX
+                                        boundary = boundary Xor CModel.DOFCodes.EnforcedFX
                                     ElseIf strAtoms(i) = "FY" Then
-                                        iEqui = iEqui Xor CModel.DOFCodes.EnforcedFY
+                                        boundary = boundary Xor CModel.DOFCodes.EnforcedFY
                                     ElseIf strAtoms(i) = "FZ" Then
-                                        iEqui = iEqui Xor CModel.DOFCodes.EnforcedFZ
+                                        boundary = boundary Xor CModel.DOFCodes.EnforcedFZ
                                     ElseIf strAtoms(i) = "MX" Then
-                                        iEqui = iEqui Xor CModel.DOFCodes.EnforcedMX
+                                        boundary = boundary Xor CModel.DOFCodes.EnforcedMX
                                     ElseIf strAtoms(i) = "MY" Then
-                                        iEqui = iEqui Xor CModel.DOFCodes.EnforcedMY
+                                        boundary = boundary Xor CModel.DOFCodes.EnforcedMY
                                     ElseIf strAtoms(i) = "MZ" Then
-                                        iEqui = iEqui Xor CModel.DOFCodes.EnforcedMZ
+                                        boundary = boundary Xor CModel.DOFCodes.EnforcedMZ
                                     End If
 
                                 Next
@@ -843,7 +842,7 @@ Public Class CCommandProcessor
                     For Each id As Integer In intTargets
                         ' Overwrites the joint's boundary, so a later support record for the same
                         ' joint replaces the earlier one.
-                        m_model.Coordinates(id).Boundary = iEqui
+                        m_model.Coordinates(id).Boundary = boundary
                     Next
                 End If
 

@@ -47,7 +47,6 @@ Public MustInherit Class CElement
     Private m_internalIndex As Integer
     Private m_elementType As ElementTypes
     Private m_incidences As List(Of Integer)
-    Private m_materialName As String
     Private m_name As String
 
     '' support FLEXI propterties: we use key/value and store in a dictionary: enumerated property / its value

@@ -43,15 +43,10 @@ Public Class CLoadItemElementOption4
 #End Region
 
 #Region "Constructor..."
-    ''' <summary>
-    ''' This parameter has the same name as the field.
-    ''' </summary>
-    Public Sub New(ByVal direction As LoadDirections, ByVal m_axisDirection As ElementAxisDirections, ByVal valueAtStart As Single, ByVal valueAtEnd As Single, ByVal targetItems As List(Of Integer))
+    Public Sub New(ByVal direction As LoadDirections, ByVal axisDirection As ElementAxisDirections, ByVal valueAtStart As Single, ByVal valueAtEnd As Single, ByVal targetItems As List(Of Integer))
         MyBase.New(CLoadItemBase.LoadItemTypes.ElementLoad_Opt4)
         m_direction = direction
-        ' The Me. prefix is required here. Without it the parameter would be assigned to itself
-        ' and the field would stay at its default.
-        Me.m_axisDirection = m_axisDirection
+        m_axisDirection = axisDirection
         m_valueAtStart = valueAtStart
         m_valueAtEnd = valueAtEnd
         m_targetItems = targetItems

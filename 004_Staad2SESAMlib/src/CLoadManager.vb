@@ -488,19 +488,19 @@ Public Class CLoadManager
 
                                                 If CUtilities.InstrMulti(inp(valIdx + 1), New String() {"GX", "GY", "GZ", "LX", "LY"}) = 1 Then
                                                     If CUtilities.InstrMulti(inp(valIdx + 2), New String() {"X", "Y"}) = 1 Then
-                                                        Dim Ldirr As CLoadItemElementOption4.LoadDirections
+                                                        Dim LoadDir As CLoadItemElementOption4.LoadDirections
                                                         If InStr(1, inp(valIdx + 1), "GX") = 1 Then
-                                                            Ldirr = CLoadItemElementOption4.LoadDirections.GX
+                                                            LoadDir = CLoadItemElementOption4.LoadDirections.GX
                                                         ElseIf InStr(1, inp(valIdx + 1), "GY") = 1 Then
-                                                            Ldirr = CLoadItemElementOption4.LoadDirections.GY
+                                                            LoadDir = CLoadItemElementOption4.LoadDirections.GY
                                                         ElseIf InStr(1, inp(valIdx + 1), "GZ") = 1 Then
-                                                            Ldirr = CLoadItemElementOption4.LoadDirections.GZ
+                                                            LoadDir = CLoadItemElementOption4.LoadDirections.GZ
                                                         ElseIf InStr(1, inp(valIdx + 1), "LX") = 1 Then
-                                                            Ldirr = CLoadItemElementOption4.LoadDirections.LX
+                                                            LoadDir = CLoadItemElementOption4.LoadDirections.LX
                                                         ElseIf InStr(1, inp(valIdx + 1), "LY") = 1 Then
-                                                            Ldirr = CLoadItemElementOption4.LoadDirections.LY
+                                                            LoadDir = CLoadItemElementOption4.LoadDirections.LY
                                                         ElseIf InStr(1, inp(valIdx + 1), "Z") = 1 Then
-                                                            Ldirr = CLoadItemElementOption4.LoadDirections.Z
+                                                            LoadDir = CLoadItemElementOption4.LoadDirections.Z
                                                         End If
 
 
@@ -517,7 +517,7 @@ Public Class CLoadManager
                                                         ' If the token after the direction is neither X/Y
                                                         ' nor JT, no item is added and reading goes on with
                                                         ' the next record.
-                                                        lcase.LoadItems.Add(New CLoadItemElementOption4(Ldirr, PAxDir, v_start, v_end, List))
+                                                        lcase.LoadItems.Add(New CLoadItemElementOption4(LoadDir, PAxDir, v_start, v_end, List))
 
                                                         'ELEMENT LOAD
                                                         '...list ... TRA { GX / GY / GZ / LX / LY } JT <pj1> <pj2> <pj3>
@@ -783,8 +783,8 @@ Public Class CLoadManager
                 Next
 
                 'Add load items
-                Dim cBase As New CLoadCombination(lcID, cb_type, builder.ToString, cmp)
-                lcase.LoadItems.Add(cBase)
+                Dim combination As New CLoadCombination(lcID, cb_type, builder.ToString, cmp)
+                lcase.LoadItems.Add(combination)
 
                 'add new load case
                 m_loadCases.Add(lcID, lcase)

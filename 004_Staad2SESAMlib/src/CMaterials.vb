@@ -46,9 +46,9 @@ Public Class CMaterials
     Public Function GetReferencedMaterials(ByRef zeroMaterialCount As Integer) As Dictionary(Of String, CMaterialBase)
 
         Dim refMaterials As New Dictionary(Of String, CMaterialBase)
-        Dim orgCount As Integer
+        Dim suffixCount As Integer
 
-        orgCount = 0
+        suffixCount = 0
         zeroMaterialCount = 0
 
         For Each element As CElement In m_model.Elements.Values
@@ -129,13 +129,13 @@ Public Class CMaterials
                                 'Create new name. Originally given name + _restNr. Ex crmat_1_1
                                 Dim materialName As String
 
-                                ' orgCount is shared by all materials in one call, so suffixes
+                                ' suffixCount is shared by all materials in one call, so suffixes
                                 ' keep rising across materials. For example, crmat_1 becomes
                                 ' crmat_1_1 and a later distinct copy of another material becomes
                                 ' other_2. The loop skips suffixes already taken.
                                 Do
-                                    orgCount += 1
-                                    materialName = flexiMaterial.Name & "_" & orgCount.ToString
+                                    suffixCount += 1
+                                    materialName = flexiMaterial.Name & "_" & suffixCount.ToString
                                 Loop While refMaterials.ContainsKey(materialName)
 
                                 flexiMaterial.Name = materialName
@@ -627,8 +627,8 @@ Public Class CMaterialIsotropic
 
 
     ''' <summary>
-    ''' Compares only the numeric properties, exactly, and ignores Name and Yield. obj must be a
-    ''' non-null CMaterialIsotropic, otherwise the cast or the member access throws.
+    ''' Compares only the numeric properties, exactly, and ignores Name and Yield. An obj that is
+    ''' Nothing or not a CMaterialIsotropic compares unequal.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
 
@@ -881,8 +881,8 @@ Public Class CMaterialOrthotropic
 
 
     ''' <summary>
-    ''' Compares only the numeric properties, exactly, and ignores Name and YIELD. obj must be a
-    ''' non-null CMaterialOrthotropic, otherwise the cast or the member access throws.
+    ''' Compares only the numeric properties, exactly, and ignores Name and YIELD. An obj that is
+    ''' Nothing or not a CMaterialOrthotropic compares unequal.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
 

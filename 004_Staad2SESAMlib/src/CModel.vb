@@ -5,7 +5,7 @@ Imports TelreTia.basicFunctions
 
 ''' <summary>
 ''' ABSTRACT data structures for facilitating operations on a structural model.
-''' Staad INPUT-related data structures reside in CParserDataStructures.vb
+''' Staad INPUT-related data structures reside in CParser.vb
 ''' </summary>
 Public Class CModel
 	Private m_parser As CParser
@@ -358,8 +358,8 @@ Public Class CModel
            Get
                Dim ar As New Generic.List(Of CElement)
 
-               For Each kvp As CElement In m_elements.Values
-                   If (kvp.ElementType And requiredType) Then ar.Add(kvp)
+               For Each el As CElement In m_elements.Values
+                   If (el.ElementType And requiredType) Then ar.Add(el)
                Next
                Return ar
            End Get
@@ -450,7 +450,7 @@ Public Class CModel
 		ShowInfo(rt, "Coordinates: " & m_coordinates.Count)
 		If boolPrintDetails Then
 			For Each n As CNode In m_coordinates.Values
-				ShowInfo(rt, CType(n, CNode).ExternalIndex.ToString.PadLeft(5) & ", " & CType(n, CNode).Coord.Formatted("F2") & ", BC= " & CType(n, CNode).BoundaryFormatted)
+				ShowInfo(rt, n.ExternalIndex.ToString.PadLeft(5) & ", " & n.Coord.Formatted("F2") & ", BC= " & n.BoundaryFormatted)
 			Next
 		End If
 
@@ -517,36 +517,34 @@ Public Class CModel
 		If boolPrintDetails AndAlso m_elements.Values.Count > 0 Then
 			ShowInfo(rt, "")
 			For Each el As CElement In m_elements.Values
-				Dim es As CElement = CType(el, CElement)
 				' The match is on the exact type, so TrussTension, TrussCompression and shells
 				' print only their material line.
-				Select Case es.ElementType
+				Select Case el.ElementType
 					Case CElement.ElementTypes.Beam2, CElement.ElementTypes.Truss
-						Dim em As CMember = CType(es, CMember)
+						Dim em As CMember = CType(el, CMember)
 						If em.Section IsNot Nothing Then
-							Select Case CType(em, CMember).EndOffsetFlag
+							Select Case em.EndOffsetFlag
 								Case CMember.EndOffsetTypes.AtStart
-									ShowInfo(rt, "Element " & CType(em, CMember).ExternalIndex & " type " & CType(em, CMember).ElementType.ToString & ", sect=" & CType(em, CMember).Section.Name & ", offset-start: " & CType(em, CMember).EndOffset(CMember.EndOffsetTypes.AtStart).Formatted("F2"))
+									ShowInfo(rt, "Element " & em.ExternalIndex & " type " & em.ElementType.ToString & ", sect=" & em.Section.Name & ", offset-start: " & em.EndOffset(CMember.EndOffsetTypes.AtStart).Formatted("F2"))
 								Case CMember.EndOffsetTypes.AtEnd
-									ShowInfo(rt, "Element " & CType(em, CMember).ExternalIndex & " type " & CType(em, CMember).ElementType.ToString & ", sect=" & CType(em, CMember).Section.Name & ", offset-end: " & CType(em, CMember).EndOffset(CMember.EndOffsetTypes.AtEnd).Formatted("F2"))
+									ShowInfo(rt, "Element " & em.ExternalIndex & " type " & em.ElementType.ToString & ", sect=" & em.Section.Name & ", offset-end: " & em.EndOffset(CMember.EndOffsetTypes.AtEnd).Formatted("F2"))
 								' EndOffsetFlag is a bit set; having both ends set gives this
 								' combined case.
 								Case CMember.EndOffsetTypes.AtStart Or CMember.EndOffsetTypes.AtEnd
-									ShowInfo(rt, "Element " & CType(em, CMember).ExternalIndex & " type " & CType(em, CMember).ElementType.ToString & ", sect=" & CType(em, CMember).Section.Name & ", offset-start: " & CType(em, CMember).EndOffset(CMember.EndOffsetTypes.AtStart).Formatted("F2") & ",-end: " & CType(em, CMember).EndOffset(CMember.EndOffsetTypes.AtEnd).Formatted("F2"))
+									ShowInfo(rt, "Element " & em.ExternalIndex & " type " & em.ElementType.ToString & ", sect=" & em.Section.Name & ", offset-start: " & em.EndOffset(CMember.EndOffsetTypes.AtStart).Formatted("F2") & ",-end: " & em.EndOffset(CMember.EndOffsetTypes.AtEnd).Formatted("F2"))
 								Case CMember.EndOffsetTypes.None
-									If Not CType(em, CMember).Section Is Nothing Then
-										ShowInfo(rt, "Element " & CType(em, CMember).ExternalIndex & " type " & CType(em, CMember).ElementType.ToString & ", sect=" & CType(em, CMember).Section.Name & ", no end offsets defined!")
+									If Not em.Section Is Nothing Then
+										ShowInfo(rt, "Element " & em.ExternalIndex & " type " & em.ElementType.ToString & ", sect=" & em.Section.Name & ", no end offsets defined!")
 									Else
-										ShowInfo(rt, "Element " & CType(em, CMember).ExternalIndex & " type " & CType(em, CMember).ElementType.ToString & ", (no section), no end offsets defined!")
+										ShowInfo(rt, "Element " & em.ExternalIndex & " type " & em.ElementType.ToString & ", (no section), no end offsets defined!")
 									End If
 							End Select
 						Else
-							ShowInfo(rt, "Element " & CType(em, CMember).ExternalIndex & " type " & CType(em, CMember).ElementType.ToString & ", has no section defined!")
+							ShowInfo(rt, "Element " & em.ExternalIndex & " type " & em.ElementType.ToString & ", has no section defined!")
 						End If
 						em = Nothing
 				End Select
-				ShowInfo(rt, "Material: " & es.MaterialName)
-				es = Nothing
+				ShowInfo(rt, "Material: " & el.MaterialName)
 			Next
 		End If
 
@@ -596,8 +594,8 @@ Public Class CModel
 							' LoadItems(0). The cast throws if that item is of another type.
 							Dim combItems As Dictionary(Of Integer, CLoadCombination.LoadCombItem) = CType(lcomb.LoadItems(0), CLoadCombination).Items
 							ShowInfo(rt, "Load combination " & lcomb.Index.ToString & " has " & combItems.Count & " item(s):")
-							For Each kvp As CLoadCombination.LoadCombItem In combItems.Values
-								ShowInfo(rt, vbTab & "index = " & kvp.Index.ToString & ", factor = " & kvp.Factor.ToString)
+							For Each combItem As CLoadCombination.LoadCombItem In combItems.Values
+								ShowInfo(rt, vbTab & "index = " & combItem.Index.ToString & ", factor = " & combItem.Factor.ToString)
 							Next
 						End If
 					Next
@@ -899,7 +897,7 @@ Public Class CModel
                    If m_sections.Sections.Count > 0 Then
                        WriteBlockHeader(sw, "Sections - standard table input (represented by nearest guess)")
                        For Each sect As CSectionBaseClass In m_sections.Sections.Values
-                           Select Case (CType(sect, CSectionBaseClass).Type)
+                           Select Case (sect.Type)
                                ' Only sections of type Standard are written from this collection.
                                ' The UPT loop below writes every section regardless of type.
                                Case CSections.SectionTypes.Standard
@@ -929,7 +927,7 @@ Public Class CModel
                        WriteBlockHeader(sw, "Beams")
 
                        For Each el As CElement In m_elements.Values
-                           Select Case (CType(el, CElement).ElementType)
+                           Select Case (el.ElementType)
                                ' Only these four member types are written; other bits in AnyBeams
                                ' are skipped here.
                                Case CElement.ElementTypes.Truss, CElement.ElementTypes.TrussTension, CElement.ElementTypes.TrussCompression, CElement.ElementTypes.Beam2
@@ -994,7 +992,7 @@ Public Class CModel
                            sw.WriteLine("TrussDefaultTension = BeamTypeTruss(btTensionOnly);")
                            sw.WriteLine("TrussDefaultCompression = BeamTypeTruss(btCompressionOnly);")
                            For Each el As CElement In m_elements.Values
-                               Select Case (CType(el, CElement).ElementType)
+                               Select Case (el.ElementType)
                                    Case CElement.ElementTypes.Truss
                                        Dim m As CMember = CType(el, CMember)
                                        If Not m_coordinates(m.Incidences(0)).Coord.Equals(m_coordinates(m.Incidences(1)).Coord, 0.001) Then
@@ -1025,8 +1023,7 @@ Public Class CModel
 
                            For Each hr As CMember.ReleaseFlags In hingeList
                                ' Hinge objects are named m_GENIE_PREFIX_HINGES plus the formatted
-                               ' flags. The assignments below spell the prefix as the literal
-                               ' "Hinge", so the two must stay equal.
+                               ' flags, and the assignments below refer to them by that name.
                                sw.WriteLine(m_GENIE_PREFIX_HINGES & CMember.GetHingeFlagsFormatted(hr, True) & " = Hinge(" & CMember.GetHingeFlagsFormatted(hr, False) & ");")
                            Next
 
@@ -1037,10 +1034,10 @@ Public Class CModel
                                    Case CElement.ElementTypes.Beam2
                                        Dim m As CMember = CType(el, CMember)
                                        If (m.ReleaseAtStart > 0) Then
-                                           sw.WriteLine(m.Name & ".setEndHinge(1, Hinge" & CMember.GetHingeFlagsFormatted(m.ReleaseAtStart, True) & ");")
+                                           sw.WriteLine(m.Name & ".setEndHinge(1, " & m_GENIE_PREFIX_HINGES & CMember.GetHingeFlagsFormatted(m.ReleaseAtStart, True) & ");")
                                        End If
                                        If (m.ReleaseAtEnd > 0) Then
-                                           sw.WriteLine(m.Name & ".setEndHinge(2, Hinge" & CMember.GetHingeFlagsFormatted(m.ReleaseAtEnd, True) & ");")
+                                           sw.WriteLine(m.Name & ".setEndHinge(2, " & m_GENIE_PREFIX_HINGES & CMember.GetHingeFlagsFormatted(m.ReleaseAtEnd, True) & ");")
                                        End If
                                        m = Nothing
                                End Select
@@ -1066,7 +1063,7 @@ Public Class CModel
 
                        WriteBlockHeader(sw, "Shells")
                        For Each el As CElement In m_elements.Values
-                           Select Case (CType(el, CElement).ElementType)
+                           Select Case (el.ElementType)
                                Case CElement.ElementTypes.Shell3, CElement.ElementTypes.Shell4, CElement.ElementTypes.Shell6, CElement.ElementTypes.Shell8
                                    Dim sb As New System.Text.StringBuilder
                                    Dim boolFirst As Boolean = False
@@ -1203,12 +1200,9 @@ Public Class CModel
                                            For Each mbrIndex As Integer In mLoad.TargetItems
 
                                                Dim mbr As CMember = CType(m_elements(mbrIndex), CMember)
-                                               Dim bci As CMember = mbr
 
                                                kk_LLoad += 1
                                                mLoad.WriteGenieLoadSyntax(sw, m_GENIE_PREFIX_LOAD_MEMBER & kk_LLoad.ToString, sLCase, Me, mbr)
-
-                                               bci = Nothing
                                            Next
 
                                        Case CLoadItemBase.LoadItemTypes.SelfWeight
@@ -1218,8 +1212,7 @@ Public Class CModel
                                            ' m/s², e.g. -1 gives -9.80665. Only the X, Y or Z
                                            ' directions write an acceleration, but self weight is
                                            ' included in any case.
-                                           Dim selfWeight As Single = mloadSW.LoadValue * 9.80665F
-                                           Dim sw_bld As New StringBuilder()
+                                           Dim selfWeight As Single = mloadSW.LoadValue * CUnits.GRAVITY
 
                                            Select Case mloadSW.Direction
                                                Case CLoadManager.LoadDirections.X
@@ -1239,12 +1232,10 @@ Public Class CModel
 
                                            For Each mbrIndex As Integer In mloadm.TargetItems
                                                Dim mshell As CShell = CType(m_elements(mbrIndex), CShell)
-                                               Dim msc As CShell = mshell
 
                                                kk_LLoad += 1
 
                                                mloadm.WriteGenieLoadSyntax(sw, m_GENIE_PREFIX_LOAD_MEMBER & kk_LLoad.ToString, sLCase, Me, mshell)
-                                               msc = Nothing
                                            Next
 
                                        Case CLoadItemBase.LoadItemTypes.ElementLoad_Opt2
@@ -1271,13 +1262,11 @@ Public Class CModel
 
                                            For Each mbrIndex As Integer In mloadDistributed.TargetItems
                                                Dim mshell As CShell = CType(m_elements(mbrIndex), CShell)
-                                               Dim msc As CShell = mshell
 
                                                kk_LLoad += 1
 
                                                'Distributed shell load defines load value per area:
                                                mloadDistributed.WriteGenieLoadSyntax(sw, m_GENIE_PREFIX_LOAD_MEMBER & kk_LLoad.ToString, sLCase, Me, mshell)
-                                               msc = Nothing
                                            Next
 
                                    End Select
@@ -1294,10 +1283,10 @@ Public Class CModel
                                    sw.WriteLine(sLCase & " = LoadCombination();")
 
                                    Dim loadCombItems As Dictionary(Of Integer, CLoadCombination.LoadCombItem) = CType(lc.LoadItems(0), CLoadCombination).Items
-                                   For Each lciKVP As CLoadCombination.LoadCombItem In loadCombItems.Values
-                                       ' "LCase" here must match m_GENIE_PREFIX_LOADCASES, which
-                                       ' named the basic cases above.
-                                       sw.WriteLine(sLCase & ".addCase(LCase" & lciKVP.Index.ToString & ", " & lciKVP.Factor.ToString & ");")
+                                   For Each combItem As CLoadCombination.LoadCombItem In loadCombItems.Values
+                                       ' The basic cases were named with m_GENIE_PREFIX_LOADCASES
+                                       ' above.
+                                       sw.WriteLine(sLCase & ".addCase(" & m_GENIE_PREFIX_LOADCASES & combItem.Index.ToString & ", " & combItem.Factor.ToString & ");")
                                    Next
                                End If
                            Next
@@ -1448,7 +1437,7 @@ Public Class CModel
 	Private Function BetaAngleCount() As Integer
 		Dim cc As Integer = 0
 		For Each el As CElement In m_elements.Values
-			Select Case (CType(el, CElement).ElementType)
+			Select Case (el.ElementType)
 				Case CElement.ElementTypes.Truss, CElement.ElementTypes.Beam2
 					If CType(el, CMember).BetaAngle <> 0.0! Then
 						cc += 1

@@ -250,7 +250,7 @@ Partial Public Class CParser
 
 							If (ii = 0) Then
 								strmOutput.WriteLine(msgToken & " " & m_parseUtilities.FormattedLineIndex(count) & "Block start: " & Me.m_blockParser.Records(ii))
-							ElseIf (ii = 0) OrElse (ii = Me.m_blockParser.Records.Count - 1) Then
+							ElseIf (ii = Me.m_blockParser.Records.Count - 1) Then
 								strmOutput.WriteLine(msgToken & " " & m_parseUtilities.FormattedLineIndex(count) & "Block end: " & Me.m_blockParser.Records(ii))
 							Else
 								strmOutput.WriteLine(msgToken & " " & m_parseUtilities.FormattedLineIndex(count) & vbTab & "Block item: " & Me.m_blockParser.Records(ii))
@@ -406,7 +406,7 @@ Partial Public Class CParser
 			' Options may appear in any order after the second atom. Unknown atoms are
 			' skipped.
 			For ii As Integer = 2 To atoms.Length - 1
-				If Not InStr(1, atoms(ii), "CYL") <> 1 Then
+				If (InStr(1, atoms(ii), "CYL") = 1) Then
 					jt.Cylindrical = True
 				ElseIf (InStr(1, atoms(ii), "REV") = 1) Then
 					jt.Reverse = True
@@ -521,21 +521,21 @@ Partial Public Class CParser
 			Return ParsingOutcomeTypes.ParseNotRecognized
 
 		ElseIf (InStr(1, atoms(0), "PME") = 1) Then
-			Dim prb As PMEMBER_COMMAND
+			Dim cmd As PMEMBER_COMMAND
 			If (InStr(1, atoms(1), "LOA") = 1) Then
-				prb.Type = PMEMBER_Options.Load
+				cmd.Type = PMEMBER_Options.Load
 			ElseIf InStr(1, atoms(1), "PRO") = 1 Then
-				prb.Type = PMEMBER_Options.Properties
+				cmd.Type = PMEMBER_Options.Properties
 			ElseIf InStr(1, atoms(1), "CON") = 1 Then
-				prb.Type = PMEMBER_Options.Constants
+				cmd.Type = PMEMBER_Options.Constants
 			End If
 
 			' No matching sub-command leaves Type at None (0) and falls through to
 			' NotRecognized at the end. With the option off, the outcome here is Ignored,
 			' unlike DEFINE PMEMBER, which reports NotImplemented.
-			If (prb.Type > 0) Then
+			If (cmd.Type > 0) Then
 				Dim first As Integer = Me.m_curInputLineLast
-				Dim result As ParsingOutcomeTypes = Me.m_cmdProc.ProcessPMember(prb, ReadRelatedRecords(records, ";"))
+				Dim result As ParsingOutcomeTypes = Me.m_cmdProc.ProcessPMember(cmd, ReadRelatedRecords(records, ";"))
 				Me.m_curInputLineFirst = first
 				Me.m_curInputLineLast = records.Index + 1
 				boolIsASpecialCase = True

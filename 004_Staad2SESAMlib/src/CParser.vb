@@ -616,7 +616,7 @@ Partial Public Class CParser
 
 		End Function
 
-		Public Function IsCommentRecorddd(rec As String) As Boolean
+		Public Function IsCommentRecord(rec As String) As Boolean
 			'assuming that the comment is placed at the very beginning(from element zero) of a rec
 			Return rec.StartsWith(TOKEN_COMMENT)
 		End Function

@@ -942,7 +942,7 @@ Public Class CSections
         '
         Dim output As New List(Of Single)
         Dim temp As System.Text.StringBuilder
-        Dim onePref As Boolean
+        Dim zeroSeen As Boolean
         Dim c As Char
         Dim i As Integer
         '
@@ -950,17 +950,17 @@ Public Class CSections
         ' A number ends at the first non-zero digit that follows one of its zeros, so every number
         ' except the last must end in 0. For example, 2001005 gives 200, 100 and 5, and 150 stays
         ' one number until a non-zero digit follows its 0.
-        onePref = False
+        zeroSeen = False
         '
         For i = 1 To s.Length - 1
             '
             c = CChar(s.Substring(i, 1))
             '
-            If (c = "0" OrElse Not onePref) Then
+            If (c = "0" OrElse Not zeroSeen) Then
                 ' still leading zero or last character is "0"
                 temp.Append(c)
                 If (c = "0") Then
-                    onePref = True
+                    zeroSeen = True
                 End If
             Else
                 ' append string in buffer to output
@@ -981,7 +981,7 @@ Public Class CSections
                     ' reset buffer
                     temp.Clear()
                     temp.Append(s.Substring(i, 1))
-                    onePref = False
+                    zeroSeen = False
                     '
                     If (i >= s.Length - 1) Then
                         ' A new number starting on the last character means fewer than N numbers,

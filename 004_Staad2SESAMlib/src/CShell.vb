@@ -18,7 +18,7 @@ Public Class CShell
 		ReleaseMZ = 32 'External Moment node should be 6
 	End Enum
 
-	Public Enum CornerRelaseIndexes
+	Public Enum CornerReleaseIndexes
 		AtNone = 0
 		AtJ1 = 1
 		AtJ2 = 2
@@ -28,10 +28,10 @@ Public Class CShell
 
 	Public Class CElementReleaseData
 		Public ReleaseFlag As ReleaseFlags
-		Public CornerIndex As CornerRelaseIndexes
+		Public CornerIndex As CornerReleaseIndexes
 
 		Public Sub New(newReleaseFlag As ReleaseFlags, _
-			newCornerIndex As CornerRelaseIndexes)
+			newCornerIndex As CornerReleaseIndexes)
 			ReleaseFlag = newReleaseFlag
 			CornerIndex = newCornerIndex
 		End Sub
