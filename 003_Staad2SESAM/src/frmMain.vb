@@ -10,7 +10,7 @@ Public Class frmMain
     ''' </summary>
     Private m_defaultTolerance As Single = 0.001F
 
-    Private Sub frmDemo_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         SetTitles()
         txtGenieTolerance.Text = m_defaultTolerance.ToString
 
@@ -35,10 +35,10 @@ Public Class frmMain
 
         If (cnt > 0) Then
             ' Setting Text raises TextChanged, which enables Convert if the file exists.
-            txtStaadModelFile.Text = Enumerable.ElementAt(args, 0)
+            txtStaadModelFile.Text = args(0)
             If (cnt > 1) Then
                 ' Accept a single argument /exit for OPTI connectivity
-                Dim str As String = Enumerable.ElementAt(args, 1)
+                Dim str As String = args(1)
                 ' Only the second argument is read, and it is compared case-insensitively; any
                 ' further arguments are ignored.
                 If (str.ToUpperInvariant().Equals("/EXIT")) Then
@@ -148,7 +148,7 @@ Public Class frmMain
 
     End Sub
 
-    Private Sub bntParse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnParse.Click
+    Private Sub btnParse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnParse.Click
         Convert(sender, e, False)
     End Sub
 
