@@ -104,8 +104,8 @@ Public Class CDBUtilities
     Public Shared Function GetTableParentTableNameFromItemName(DBInfo As CStaadSectionDBItemInfo, itemName As String) As String
         itemName = itemName.ToUpper
         For Each tableKey In DBInfo.TableInfoItems.Keys
-            Dim teste = GetDBItems(p_DB_CONNECTION_STRING, DBInfo.DBFileInfo.FullName, tableKey, "StaadName")
-            For Each item In teste
+            Dim staadNames = GetDBItems(p_DB_CONNECTION_STRING, DBInfo.DBFileInfo.FullName, tableKey, "StaadName")
+            For Each item In staadNames
                 If item.ToUpper = itemName Then
                     Return tableKey
                 End If
@@ -124,7 +124,7 @@ Public Class CDBUtilities
         Dim dbConn As OleDbConnection
         Dim dbReader As OleDbDataReader
         Dim sqlQuery As String
-        Dim i As Integer
+
 
         Dim refTablesCount As Integer
         Dim DBInfoItems As Dictionary(Of String, String)
@@ -269,16 +269,14 @@ Public Class CDBUtilities
             aCommand.Parameters.AddWithValue("@StaadName", If(fieldName, String.Empty))
             aDataReader = aCommand.ExecuteReader()
             Dim rtnValue As New List(Of String)
-            Dim j, k As Integer
+            Dim k As Integer
 
             While aDataReader.Read
-                j = 0
                 For k = 0 To aDataReader.FieldCount - 1
                     If Information.IsDBNull(aDataReader.Item(k)) Then
                         Exit For
                     Else
                         rtnValue.Add(aDataReader.Item(k).ToString)
-                        j += 1
                     End If
                 Next
             End While

@@ -38,7 +38,7 @@ Public Class frmMapSections
             .View = View.Details
         End With
     End Sub
-    Private Sub frmModelDetails_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub frmMapSections_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' Activated fires every time the window regains focus, so this flag limits processing to
         ' the first activation. It is set before the DoEvents calls so a re-activation raised
         ' while they pump messages cannot start a second pass.
@@ -64,7 +64,6 @@ Public Class frmMapSections
             If TypeOf element Is Staad2SESAMlib.CMember Then
 
                 With CType(element, Staad2SESAMlib.CMember)
-                    Dim sectionType As Staad2SESAMlib.CSections.SectionTypes = .Section.Type
                     Dim sectionName As String = .Section.Name
 
                     ' Members sharing a section name share one list of external indexes. The

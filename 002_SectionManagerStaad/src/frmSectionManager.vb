@@ -101,7 +101,7 @@ Public Class frmSectionManager
             m_DBItems.Clear()
             Application.DoEvents()
             Dim di As New IO.DirectoryInfo(folder)
-            Dim files As IO.FileInfo() = di.GetFiles("*.mdb", IO.SearchOption.TopDirectoryOnly)
+            Dim files As IO.FileInfo() = di.GetFiles("*" & p_DB_EXT, IO.SearchOption.TopDirectoryOnly)
             If files.Length > 0 Then
                 ReadDBInfo(di, files)
                 btnProcessSections.Enabled = True
@@ -121,7 +121,7 @@ Public Class frmSectionManager
         Dim DB_Count As Integer = 0
         For Each file As IO.FileInfo In files
             Dim DB_Name As String = file.Name.Replace(file.Extension, "")
-            CDBUtilities.CollectDBInfo("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=", DB_Name, file, m_DBItems)
+            CDBUtilities.CollectDBInfo(p_DB_CONNECTION_STRING, DB_Name, file, m_DBItems)
             With lvwDBNames
                 .BeginUpdate()
                 Dim item As ListViewItem = lvwDBNames.Items.Add(DB_Name)
@@ -148,12 +148,12 @@ Public Class frmSectionManager
             m_curDBName = lvwDBNames.SelectedItems(0).Text
             ' The path is rebuilt from the text box and the list text, so a database name must
             ' stay the file name without ".mdb".
-            m_curDBPath = txtDBLocation.Text & "\" & m_curDBName & ".mdb"
+            m_curDBPath = txtDBLocation.Text & "\" & m_curDBName & p_DB_EXT
             With lvwTableNames
                 .SuspendLayout()
                 .Items.Clear()
                 For Each tableinfoitem As CTableInfoItem In m_DBItems(m_curDBName).TableInfoItems.Values
-                    Dim item As ListViewItem = .Items.Add(tableinfoitem.Name)
+                    .Items.Add(tableinfoitem.Name)
                 Next
                 .ResumeLayout()
                 lblTableNames.Text = "Tables (" & m_DBItems(m_curDBName).TableInfoItems.Count.ToString & "):"
@@ -175,13 +175,13 @@ Public Class frmSectionManager
             Try
                 ' A table without a "StaadName" column is expected to throw; the catch below
                 ' clears the lists.
-                Dim items As List(Of String) = CDBUtilities.GetDBItems("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=", m_curDBPath, m_curTableName, "StaadName")
+                Dim items As List(Of String) = CDBUtilities.GetDBItems(p_DB_CONNECTION_STRING, m_curDBPath, m_curTableName, "StaadName")
                 If items.Count > 0 Then
                     With lvwItemNames
                         .SuspendLayout()
                         .Items.Clear()
                         For Each item As String In items
-                            Dim li As ListViewItem = .Items.Add(item)
+                            .Items.Add(item)
                         Next
                         .ResumeLayout()
                         lblTableItems.Text = "Items(" & .Items.Count.ToString & "):"
@@ -205,7 +205,7 @@ Public Class frmSectionManager
     Private Sub lvwItemNames_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lvwItemNames.SelectedIndexChanged
         If lvwItemNames.SelectedItems.Count = 1 Then
             m_curItemName = lvwItemNames.SelectedItems(0).Text
-            Dim values As List(Of String) = CDBUtilities.GetDBFieldValues("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=", m_curDBPath, m_curTableName, m_curItemName)
+            Dim values As List(Of String) = CDBUtilities.GetDBFieldValues(p_DB_CONNECTION_STRING, m_curDBPath, m_curTableName, m_curItemName)
             ' Values are matched to FieldNames and FieldUnits by position, so both need at least
             ' as many entries as values.
             Dim tableInfo As CTableInfoItem = m_DBItems(m_curDBName).TableInfoItems(m_curTableName)
