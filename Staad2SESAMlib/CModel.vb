@@ -194,11 +194,11 @@ Public Class CModel
                ' Only Beam2 elements are checked, matching GetListOfUniqueHinges and the hinge
                ' assignment loop in WriteGenieFile. Releases on trusses are never written.
                If (el.ElementType = CElement.ElementTypes.Beam2) Then
-                   Dim pm As CMember = CType(el, CMember)
-                   If ((pm.ReleaseAtStart > 0) OrElse (pm.ReleaseAtEnd > 0)) Then
+                   Dim m As CMember = CType(el, CMember)
+                   If ((m.ReleaseAtStart > 0) OrElse (m.ReleaseAtEnd > 0)) Then
                        Return True
                    End If
-                   pm = Nothing
+                   m = Nothing
                End If
            Next
 
@@ -1228,14 +1228,14 @@ Public Class CModel
 
                                        Case CLoadItemBase.LoadItemTypes.ElementLoad_Opt1
                                            'Staad syntax: ELEMENT LOAD <elemlist> <Load_Dir> <Load_Value> [<Load_Vector> <Start_Ratio><End_Ratio> | GLOBAL ] [<Loadtype>]
-                                           Dim mloadm As CLoadItemElementOption1 = CType(li, CLoadItemElementOption1)
+                                           Dim mloadGlobal As CLoadItemElementOption1 = CType(li, CLoadItemElementOption1)
 
-                                           For Each mbrIndex As Integer In mloadm.TargetItems
+                                           For Each mbrIndex As Integer In mloadGlobal.TargetItems
                                                Dim mshell As CShell = CType(m_elements(mbrIndex), CShell)
 
                                                kk_LLoad += 1
 
-                                               mloadm.WriteGenieLoadSyntax(sw, m_GENIE_PREFIX_LOAD_MEMBER & kk_LLoad.ToString, sLCase, Me, mshell)
+                                               mloadGlobal.WriteGenieLoadSyntax(sw, m_GENIE_PREFIX_LOAD_MEMBER & kk_LLoad.ToString, sLCase, Me, mshell)
                                            Next
 
                                        Case CLoadItemBase.LoadItemTypes.ElementLoad_Opt2
