@@ -125,7 +125,6 @@ Public Class CDBUtilities
         Dim dbReader As OleDbDataReader
         Dim sqlQuery As String
 
-
         Dim refTablesCount As Integer
         Dim DBInfoItems As Dictionary(Of String, String)
         Dim FieldNames As List(Of String)
